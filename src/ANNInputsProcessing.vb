@@ -412,12 +412,12 @@ Public Class ANNInputsProcessing
     ''' overlap, the buffer visited last wins.
     ''' </summary>
     Public Sub AssignBufferIDToLayer(ByVal WellsDBName As String, ByVal pWellsTableName As String, ByVal sufix As String, Optional ByVal m_Progressbar As ProgressBar = Nothing)
-        Dim m_dbutilities As Melvorix.Geospatial.dbutilities = New Melvorix.Geospatial.dbutilities
-        Dim wWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = Melvorix.Geospatial.dbutilities.OpenAccessDatabase(WellsDBName)
+        Dim m_dbutilities As dbutilities = New dbutilities
+        Dim wWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = dbutilities.OpenAccessDatabase(WellsDBName)
         Dim m_pointLayer As IFeatureClass = wWorkspace.OpenFeatureClass(pWellsTableName)
         Dim bufferID_fieldIndex As Integer = m_pointLayer.FindField("BufferID" & sufix)
         If bufferID_fieldIndex = -1 Then
-            Melvorix.Geospatial.dbutilities.AddField(m_pointLayer, "BufferID" & sufix, True, esriFieldType.esriFieldTypeString, 15)
+            dbutilities.AddField(m_pointLayer, "BufferID" & sufix, True, esriFieldType.esriFieldTypeString, 15)
             bufferID_fieldIndex = m_pointLayer.FindField("BufferID" & sufix)
             'Add field
         Else
@@ -425,7 +425,7 @@ Public Class ANNInputsProcessing
             ClearFCField(m_dbPumping, pWellsTableName, "BufferID" & sufix)
         End If
         'Open the buffers layers to get the buffer Id
-        Dim m_bufferWsp As IFeatureWorkspace = Melvorix.Geospatial.dbutilities.OpenAccessDatabase(BuffersDatabase)
+        Dim m_bufferWsp As IFeatureWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
         Dim bufferID_in_bufferTable As IFeatureClass = m_bufferWsp.OpenFeatureClass(buffersTableName)
         Dim bufferIDInBufferFieldIndex = bufferID_in_bufferTable.FindField("BufferID")
         If bufferIDInBufferFieldIndex = -1 Then
@@ -723,7 +723,7 @@ Public Class ANNInputsProcessing
         Dim BFieldsLayer As ESRI.ArcGIS.Carto.ILayer = GISUtilities.GetLayer(m_app, m_DataManagement.ComboBoxBFields.Text, False)
         Dim pBFieldsFeatLayer As IFeatureLayer = New ESRI.ArcGIS.Carto.FeatureLayer
         pBFieldsFeatLayer = BFieldsLayer
-        Dim m_workspaceFact As IFeatureWorkspace = Melvorix.Geospatial.dbutilities.OpenAccessDatabase(BuffersDatabase)
+        Dim m_workspaceFact As IFeatureWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
         Dim m_DBWorkspace As IWorkspace = m_workspaceFact
         If dbutilities.DataSetExist(m_DBWorkspace, OutLayerName) Then
             dbutilities.DeleteDataSet(m_DBWorkspace, OutLayerName)
@@ -775,7 +775,7 @@ Public Class ANNInputsProcessing
         Dim BcanalLayer As ESRI.ArcGIS.Carto.ILayer = GISUtilities.GetLayer(m_app, m_DataManagement.ComboBoxCanals.Text, False)
         Dim pBCanalsFeatLayer As IFeatureLayer = New ESRI.ArcGIS.Carto.FeatureLayer
         pBCanalsFeatLayer = BcanalLayer
-        Dim m_workspaceFact As IFeatureWorkspace = Melvorix.Geospatial.dbutilities.OpenAccessDatabase(BuffersDatabase)
+        Dim m_workspaceFact As IFeatureWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
         Dim m_DBWorkspace As IWorkspace = m_workspaceFact
         '****************************
         '** Intersecting Canals To Buffers - Create buffer layer

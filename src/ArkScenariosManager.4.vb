@@ -106,10 +106,6 @@ Partial Public Class ArkScenariosManager
         PrevBaseNetwork
     End Enum
 
-    Public Delegate Sub changeSelectedScenarioEventHandler(ByVal scenario As String)
-    Public Delegate Sub messageEventHandler(ByVal msg As String)
-    Public Delegate Sub updateScenarioListEventHandler(ByVal scenariolist() As Object)
-
     Private Sub TextBoxGWR_ANNFilesPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' With no active scenario, edits to the box are not stored anywhere.
         If m_ActScenario Is Nothing Then Exit Sub

@@ -1006,8 +1006,7 @@ Public Class MODFLOWUtil
         Input(FNum, IRCALC2)
 
         For j = 1 To Kstps
-            progressDisplay.PreProcessAction = "T.S. " & j & " of " & Kstps
-            progressDisplay.Repaint()
+            RaiseEvent StepProgressBar()
             Input(FNum, TypeEtvdp)
             Input(FNum, inIrcalc)
             Input(FNum, inPEVT)

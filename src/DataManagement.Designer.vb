@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class NewDataManagement
+Partial Class DataManagement
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -576,14 +576,14 @@ Partial Class NewDataManagement
         Me.Button1.TabIndex = 70
         Me.Button1.Text = "Done"
         '
-        'NewDataManagement
+        'DataManagement
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(368, 630)
         Me.Controls.Add(Me.Button1)
         Me.Controls.Add(Me.TabControl1)
         Me.Controls.Add(Me.GroupBox3)
-        Me.Name = "NewDataManagement"
+        Me.Name = "DataManagement"
         Me.Text = "NewDataManagement"
         Me.GroupBox3.ResumeLayout(False)
         Me.TabControl1.ResumeLayout(False)

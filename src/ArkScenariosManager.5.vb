@@ -1,0 +1,74 @@
+Partial Public Class ArkScenariosManager
+    Inherits System.Windows.Forms.UserControl
+
+    Private m_gridStl As DataGridTableStyle
+    Private m_gridSt2 As DataGridTableStyle
+    Private m_gridSt3 As DataGridTableStyle
+    Private m_enhanced As Boolean
+    Private scenariosView As DataView
+    Private scenariosViewCanals As DataView
+    Private scenariosViewArea As DataView
+
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents ButtonANNSimulDataset As System.Windows.Forms.Button
+    Friend WithEvents ButtonApplyCnst As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseANNs As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseMODFLOWSolution As System.Windows.Forms.Button
+    Friend WithEvents ButtonCanalsExport As System.Windows.Forms.Button
+    Friend WithEvents ButtonCanalsImport As System.Windows.Forms.Button
+    Friend WithEvents ButtonDelScenario As System.Windows.Forms.Button
+    Friend WithEvents ButtonMODFLOWConc As System.Windows.Forms.Button
+    Friend WithEvents ButtonMODFLOWRiver As System.Windows.Forms.Button
+    Friend WithEvents ButtonSaveScenario As System.Windows.Forms.Button
+    Friend WithEvents ButtonnewScenario As System.Windows.Forms.Button
+    Friend WithEvents CheckBoxANNPrefs As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxChnLoss_DBugOn As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxGWR_DBugOn As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxRTran_DBugOn As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxRech_ANNDebug As System.Windows.Forms.CheckBox
+    Friend WithEvents DataGridAreas As System.Windows.Forms.DataGrid
+    Friend WithEvents DataGridCanals As System.Windows.Forms.DataGrid
+    Friend WithEvents DataGridScnPrefs As System.Windows.Forms.DataGrid
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox13 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox6 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox7 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox9 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBoxRechANN As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBoxScenarios As System.Windows.Forms.GroupBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents PanelAreas As System.Windows.Forms.Panel
+    Friend WithEvents PanelCanals As System.Windows.Forms.Panel
+    Friend WithEvents PanelCanalsGrid As System.Windows.Forms.Panel
+    Friend WithEvents TabControlANNPrefs As System.Windows.Forms.TabControl
+    Friend WithEvents TabControlPrefs As System.Windows.Forms.TabControl
+    Friend WithEvents TabPageANNPrefs As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageChnLoss As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageConstValues As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageDrainPump As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageGW As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageMODFLOW As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageRech As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageRechSeep As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageResWQ As System.Windows.Forms.TabPage
+End Class

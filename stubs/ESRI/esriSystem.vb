@@ -1,0 +1,47 @@
+' Stand-in for the GIS host program's ESRI.ArcGIS.esriSystem and Catalog: arrays, property sets,
+' UIDs, clone and name objects, and the catalog interfaces, with the members that src calls.
+Imports ESRI.ArcGIS.Geodatabase
+
+Namespace ESRI.ArcGIS.esriSystem
+    Public Interface IArray
+        ReadOnly Property Count As Integer
+        ReadOnly Property Element(ByVal index As Integer) As Object
+        Sub RemoveAll()
+    End Interface
+
+    Public Interface IPropertySet
+        Sub SetProperty(ByVal name As String, ByVal value As Object)
+    End Interface
+
+    Public Interface IClone
+        Function Clone() As IClone
+    End Interface
+
+    Public Interface IName
+        Function Open() As Object
+    End Interface
+
+    Public Class PropertySet
+        Public Sub New()
+            Throw New NotImplementedException("ESRI.ArcGIS.esriSystem.PropertySet stand-in")
+        End Sub
+    End Class
+
+    Public Class UID
+        Public Property Value As Object
+    End Class
+End Namespace
+
+Namespace ESRI.ArcGIS.Catalog
+    Public Interface IGxDatabase
+        ReadOnly Property Workspace As IWorkspace
+    End Interface
+
+    Public Interface IGxCatalog
+        Function GetObjectFromFullName(ByVal name As String, ByRef numFound As Integer) As Object
+    End Interface
+
+    Public Interface IGxRemoteDatabaseFolder
+        ReadOnly Property Path As String
+    End Interface
+End Namespace
