@@ -587,7 +587,7 @@ Partial Public Class ArkScenariosManager
         query = query & "  SET Modsim_Demands.MOD_AddPumping = Pumped2Months!Pump_Total;"
         m_dbUtils.ExecuteQuery(query, False)
 
-        query = "DROP Pumped2Months"
+        query = "DROP TABLE Pumped2Months"
         m_dbUtils.ExecuteQuery(query, True)
 
     End Sub

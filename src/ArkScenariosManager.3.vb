@@ -193,7 +193,7 @@ Partial Public Class ArkScenariosManager
         query += " SELECT * FROM LinksOutput IN '" & BaseNetOUTPUTName & "'"
         ' Only rows whose output matches the step m_TS are updated. Other links keep their
         ' previous Flow.
-        query += " )]. AS m_LinksOutput ON m_LinksInfo.LNumber = m_LinksOutput.LNumber SET RiverLinksBufferID.Flow =  [LinksOutput]![Flow]"
+        query += " )]. AS m_LinksOutput ON m_LinksInfo.LNumber = m_LinksOutput.LNumber SET RiverLinksBufferID.Flow =  [m_LinksOutput]![Flow]"
         query += " WHERE (((m_LinksOutput.TSIndex)=" & m_TS & "));"
         m_dbUtils.ExecuteQuery(query, False)
 
