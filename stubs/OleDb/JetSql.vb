@@ -335,7 +335,7 @@ Namespace Global.System.Data.OleDb
         ''' first folder when it is given, else the connect string's) is loaded into a temporary table.
         ''' </summary>
         Private Sub TextDriverSources(ByVal toks As List(Of Tok))
-            For i As Integer = 0 To toks.Count - 1
+            For i As Integer = toks.Count - 1 To 0 Step -1
                 If toks(i).Kind <> Kind.Brk OrElse Not toks(i).Bare.Contains("#") Then Continue For
                 Dim inWord As Integer = NextSig(toks, i + 1)
                 If inWord >= toks.Count OrElse Not toks(inWord).IsWord("IN") Then Continue For
@@ -383,9 +383,9 @@ Namespace Global.System.Data.OleDb
         Private Shared Sub MapDdlTypes(ByVal toks As List(Of Tok))
             Dim depth As Integer = 0
             For i As Integer = 0 To toks.Count - 1
+                If toks(i).IsSym("(") Then depth += 1
                 If toks(i).IsSym(")") Then depth -= 1
                 Dim startsColumn As Boolean = (depth = 1 AndAlso (toks(i).IsSym("(") OrElse toks(i).IsSym(","))) OrElse (depth = 0 AndAlso toks(i).IsWord("ADD"))
-                If toks(i).IsSym("(") Then depth += 1
                 If Not startsColumn Then Continue For
                 Dim name As Integer = NextSig(toks, i + 1)
                 If name < toks.Count AndAlso toks(name).IsWord("COLUMN") Then name = NextSig(toks, name + 1)
