@@ -73,7 +73,7 @@ Partial Public Class ArkScenariosManager
 
     End Sub
 
-    Private Sub ButtonApplyCnst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonApplyCnst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonApplyCnst.Click
         Dim i As Integer
         Dim whereExpression As String = "[ScenarioName] = '" & ComboBoxActScenario.Text & "'"
         Dim filteredRows() As DataRow

@@ -219,26 +219,26 @@ Partial Public Class ArkScenariosManager
         End If
     End Function
 
-    Private Sub MODFLOWFileNameLabel_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MODFLOWFileNameLabel_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MODFLOWFileNameLabel.TextChanged
         ' Without an active scenario, the typed path is not stored.
         If Not (m_ActScenario Is Nothing) Then
             m_ActScenario.Item("MODFLOWSolution") = Me.MODFLOWFileNameLabel.Text
         End If
     End Sub
 
-    Private Sub MODFLOWRiverFileName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MODFLOWRiverFileName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MODFLOWRiverFileName.TextChanged
         If Not (m_ActScenario Is Nothing) Then
             m_ActScenario.Item("MODFLOWRiverFile") = Me.MODFLOWRiverFileName.Text
         End If
     End Sub
 
-    Private Sub MODFLOWConcentrationFile_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MODFLOWConcentrationFile_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MODFLOWConcentrationFile.TextChanged
         If Not (m_ActScenario Is Nothing) Then
             m_ActScenario.Item("MODFLOWQualityOuput") = Me.MODFLOWConcentrationFile.Text
         End If
     End Sub
 
-    Private Sub ButtonBrowseMODFLOWSolution_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ButtonBrowseMODFLOWSolution_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonBrowseMODFLOWSolution.Click
         MODFLOWFileNameLabel.Text = Me.OpenMODFLOWFile("*40.ccf")
     End Sub
     Private Function OpenMODFLOWFile(ByVal ext As String) As String
@@ -252,11 +252,11 @@ Partial Public Class ArkScenariosManager
         End If
     End Function
 
-    Private Sub ButtonMODFLOWRiver_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ButtonMODFLOWRiver_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonMODFLOWRiver.Click
         Me.MODFLOWRiverFileName.Text = Me.OpenMODFLOWFile("*.riv")
     End Sub
 
-    Private Sub ButtonMODFLOWConc_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ButtonMODFLOWConc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonMODFLOWConc.Click
         Me.MODFLOWConcentrationFile.Text = Me.OpenMODFLOWFile("*.con")
     End Sub
 

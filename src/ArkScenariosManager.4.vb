@@ -106,45 +106,45 @@ Partial Public Class ArkScenariosManager
         PrevBaseNetwork
     End Enum
 
-    Private Sub TextBoxGWR_ANNFilesPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxGWR_ANNFilesPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxGWR_ANNFilesPath.TextChanged
         ' With no active scenario, edits to the box are not stored anywhere.
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("GWR_ANNFilesPath") = TextBoxGWR_ANNFilesPath.Text
     End Sub
-    Private Sub TextBoxGWR_ANNBaseName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxGWR_ANNBaseName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxGWR_ANNBaseName.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("GWR_ANNBaseName") = TextBoxGWR_ANNBaseName.Text
     End Sub
 
-    Private Sub CheckBoxIrrigPumping_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckBoxIrrigPumping_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBoxIrrigPumping.CheckedChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("VertDrainage") = CheckBoxIrrigPumping.Checked
     End Sub
-    Private Sub TextBoxRech_ANNPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxRech_ANNPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxRech_ANNPath.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("Rech_ANNFilesPath") = TextBoxRech_ANNPath.Text
     End Sub
 
-    Private Sub TextBoxRech_ExpPrefix_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxRech_ExpPrefix_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxRech_ExpPrefix.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("Rech_ANNBaseName") = TextBoxRech_ExpPrefix.Text
     End Sub
 
-    Private Sub TextBoxRTran_ANNFilesPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxRTran_ANNFilesPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxRTran_ANNFilesPath.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("RTrans_ANNFilesPath") = TextBoxRTran_ANNFilesPath.Text
     End Sub
 
-    Private Sub TextBoxRTrans_ANNBaseName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxRTrans_ANNBaseName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxRTrans_ANNBaseName.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("RTrans_ANNBaseName") = TextBoxRTrans_ANNBaseName.Text
     End Sub
 
-    Private Sub TextBoxChnLoss_ANNPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxChnLoss_ANNPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxChnLoss_ANNPath.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("ChnLoss_ANNFilesPath") = TextBoxChnLoss_ANNPath.Text
     End Sub
-    Private Sub TextBoxChnLoss_Basename_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxChnLoss_Basename_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxChnLoss_Basename.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("ChnLoss_ANNBaseName") = TextBoxChnLoss_Basename.Text
     End Sub
@@ -202,7 +202,7 @@ Partial Public Class ArkScenariosManager
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub RadioButtonRech_Anal_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RadioButtonRech_Anal_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButtonRech_Anal.CheckedChanged
         If m_ActScenario Is Nothing Then Exit Sub
         If RadioButtonRech_Anal.Checked = True Then
             m_ActScenario.Item("Rech_ANNFilesPath") = TextBoxRech_ANNPath.Text
@@ -232,13 +232,13 @@ Partial Public Class ArkScenariosManager
         RadioButtonSeep_ANN.Checked = True
     End Sub
 
-    Private Sub TextBoxGWR_ANNBaseNameTRIB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxGWR_ANNBaseNameTRIB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxGWR_ANNBaseNameTRIB.TextChanged
         If m_ActScenario Is Nothing Then Exit Sub
         m_ActScenario.Item("GWR_ANNBaseNameTRIB") = TextBoxGWR_ANNBaseNameTRIB.Text
     End Sub
 
     Private WithEvents m_SimDataset As ANNSimulDataset
-    Private Sub ButtonANNSimulDataset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonANNSimulDataset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonANNSimulDataset.Click
 
         Try
             ' On the first click m_SimDataset is Nothing and RemoveHandler throws; the empty Catch

@@ -1,13 +1,65 @@
 Partial Public Class ArkScenariosManager
     Inherits System.Windows.Forms.UserControl
 
-    Private m_gridStl As DataGridTableStyle
+    Private m_gridStl As New DataGridTableStyle
     Private m_gridSt2 As DataGridTableStyle
     Private m_gridSt3 As DataGridTableStyle
     Private m_enhanced As Boolean
     Private scenariosView As DataView
     Private scenariosViewCanals As DataView
     Private scenariosViewArea As DataView
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+    End Sub
+
+    ''' <summary>
+    ''' Called by the host once it has the project: the data-model database, the pumping wells
+    ''' database and its table, the time-series database and the ANN input/output database.
+    ''' </summary>
+    Public Sub InitializeProject(ByVal projectDBName As String, ByVal pumpingWellsDBName As String, ByVal pumpTableName As String, ByVal timeSeriesDBName As String, ByVal annIODatabase As String)
+        dBName = projectDBName
+        m_PumpingWellsDBName = pumpingWellsDBName
+        m_pumpTableName = pumpTableName
+        m_timeSeriesDBName = timeSeriesDBName
+        ANN_IO_Database = annIODatabase
+        m_dbUtils = New MyDBUtils(dBName, False)
+        m_DBUtil_2 = New MyDBUtils(m_PumpingWellsDBName, False)
+
+        ReloadBaseNetwork()
+        CheckRequiredFields()
+        CreateNewScenariosTable()
+    End Sub
+
+    Private Function BrowseFolder() As String
+        Dim folderDialog As New FolderBrowserDialog
+        ' A cancelled dialog returns Nothing, as OpenMODFLOWFile does.
+        If folderDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            Return folderDialog.SelectedPath
+        Else
+            Return Nothing
+        End If
+    End Function
+
+    Private Sub ButtonBrowseANNs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonBrowseANNs.Click
+        TextBoxGWR_ANNFilesPath.Text = BrowseFolder()
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        TextBoxRTran_ANNFilesPath.Text = BrowseFolder()
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        TextBoxRech_ANNPath.Text = BrowseFolder()
+    End Sub
+
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        TextBoxChnLoss_ANNPath.Text = BrowseFolder()
+    End Sub
 
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents Button2 As System.Windows.Forms.Button

@@ -405,7 +405,7 @@ Partial Public Class ArkScenariosManager
     End Sub
 
 
-    Private Sub ComboBoxActScenario_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ComboBoxActScenario_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxActScenario.SelectedIndexChanged
 
         'Canals and Basins Areas Tabs
         LoadTableData(scenariosCanals, DataGridCanals, scenariosViewCanals)
@@ -482,7 +482,7 @@ Partial Public Class ArkScenariosManager
     End Sub
 
 
-    Private Sub ButtonnewScenario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonnewScenario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonnewScenario.Click
         Dim m_newScenario As New NewScenario
         m_newScenario.ShowDialog()
         If m_newScenario.canceled = False Then
@@ -594,7 +594,7 @@ Partial Public Class ArkScenariosManager
 
     End Sub
 
-    Private Sub ButtonDelScenario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonDelScenario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDelScenario.Click
         Dim m_result As DialogResult
         m_result = MessageBox.Show("Do you want to delete the scenario: " & ComboBoxActScenario.Text, "Delete Scenario", MessageBoxButtons.YesNo)
         If m_result = Windows.Forms.DialogResult.Yes Then
@@ -682,11 +682,11 @@ Partial Public Class ArkScenariosManager
 
     End Sub
 
-    Private Sub ButtonSaveScenario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonSaveScenario_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonSaveScenario.Click
         SaveScenariosTable()
     End Sub
 
-    Private Sub ButtonCanalsImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonCanalsImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCanalsImport.Click
 
         Dim m_dbutils As New MyDBUtils(dBName, False)
 
@@ -708,7 +708,7 @@ Partial Public Class ArkScenariosManager
 
     End Sub
 
-    Private Sub ButtonCanalsExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonCanalsExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCanalsExport.Click
 
         'Save First
         Dim m_result As DialogResult

@@ -87,8 +87,11 @@ End Namespace
 
 Namespace Melvorix.Modsim.NetworkUtils
     Public Class ModelOutputSupport
+        ''' <summary>The path without its extension.</summary>
         Public Shared Function BaseNameString(ByVal fileName As String) As String
-            Throw New NotImplementedException("Melvorix.Modsim ModelOutputSupport.BaseNameString stand-in")
+            Dim dot As Integer = fileName.LastIndexOf("."c)
+            If dot > fileName.LastIndexOfAny({"\"c, "/"c}) Then Return fileName.Substring(0, dot)
+            Return fileName
         End Function
     End Class
 End Namespace

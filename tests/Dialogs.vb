@@ -41,6 +41,29 @@ Public Module Dialogs
         Return seen
     End Function
 
+    ''' <summary>Picks a folder in a folder dialog, through its tree, and clicks OK.</summary>
+    Public Function ChooseFolder(ByVal dialog As Form, ByVal folder As String) As Boolean
+        Dim tree As TreeView = AllControls(dialog).OfType(Of TreeView)().FirstOrDefault()
+        If tree Is Nothing Then Return False
+        Dim node As TreeNode = tree.Nodes(0)
+        For Each name As String In {"My Computer", "HDD"}.Concat(folder.Split({"/"c}, StringSplitOptions.RemoveEmptyEntries))
+            node.Expand()
+            node = node.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name OrElse n.Text.StartsWith(name & " ("))
+        Next
+        tree.SelectedNode = node
+        AllControls(dialog).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+        Return True
+    End Function
+
+    ''' <summary>Types a file's path into a file dialog and clicks Open.</summary>
+    Public Function ChooseFile(ByVal dialog As Form, ByVal file As String) As Boolean
+        Dim open As Button = AllControls(dialog).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Open")
+        If open Is Nothing Then Return False
+        AllControls(dialog).OfType(Of ComboBox)().First(Function(c) c.Text = "").Text = file
+        open.PerformClick()
+        Return True
+    End Function
+
     Public Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
         For Each c As Control In parent.Controls
             Yield c

@@ -445,25 +445,34 @@ Namespace Global.System.Data.OleDb
             Dim source As List(Of Tok) = toks.GetRange(NextSig(toks, 0) + 1, setAt - NextSig(toks, 0) - 1)
             Dim assignEnd As Integer = If(whereAt < 0, toks.Count, whereAt)
             Dim qualifier As String = Nothing
-            Dim assigns As New List(Of String)
+            Dim assigns As New List(Of List(Of Tok))
             For Each part As List(Of Tok) In SplitTopLevel(toks.GetRange(setAt + 1, assignEnd - setAt - 1))
                 Dim a As Integer = NextSig(part, 0), dot As Integer = NextSig(part, a + 1)
                 If dot < part.Count AndAlso part(dot).IsSym(".") Then
                     If qualifier Is Nothing Then qualifier = part(a).Bare
                     part.RemoveRange(a, NextSig(part, dot + 1) - a)
                 End If
-                assigns.Add(Render(part).Trim())
+                assigns.Add(part)
             Next
             Dim where As String = If(whereAt < 0, "", Render(toks.Skip(whereAt + 1)).Trim())
-            Dim setClause As String = " SET " & String.Join(", ", assigns)
-            If Not source.Any(Function(t) t.IsWord("JOIN")) Then
-                Return Tokenize("UPDATE " & Render(source).Trim() & setClause & If(where = "", "", " WHERE " & where))
-            End If
-
             Dim items As New List(Of Source)
-            ParseJoin(source, 0, source.Count, items)
             Dim targetAt As Integer = 0
-            If qualifier IsNot Nothing Then targetAt = Math.Max(0, items.FindIndex(Function(s) String.Equals(s.Name, qualifier, StringComparison.OrdinalIgnoreCase)))
+            Dim target As String = Render(source).Trim()
+            If source.Any(Function(t) t.IsWord("JOIN")) Then
+                ParseJoin(source, 0, source.Count, items)
+                If qualifier IsNot Nothing Then targetAt = Math.Max(0, items.FindIndex(Function(s) String.Equals(s.Name, qualifier, StringComparison.OrdinalIgnoreCase)))
+                target = items(targetAt).Text
+            End If
+            ' Jet rounds a value stored into a whole-number column; SQLite would keep the fraction.
+            Dim whole As HashSet(Of String) = WholeNumberColumns(target)
+            Dim setClause As String = " SET " & String.Join(", ", assigns.Select(Function(p)
+                Dim eq As Integer = p.FindIndex(Function(t) t.IsSym("="))
+                Dim column As String = Render(p.Take(eq)).Trim()
+                Dim value As String = Render(p.Skip(eq + 1)).Trim()
+                Return column & " = " & If(whole.Contains(column.Trim("["c, "]"c)), "CAST(round(" & value & ") AS INTEGER)", value)
+            End Function))
+            If items.Count = 0 Then Return Tokenize("UPDATE " & target & setClause & If(where = "", "", " WHERE " & where))
+
             Dim conditions As New List(Of String)
             Dim from As New StringBuilder
             For k As Integer = 0 To items.Count - 1
@@ -477,7 +486,20 @@ Namespace Global.System.Data.OleDb
                 End If
             Next
             If where <> "" Then conditions.Add("(" & where & ")")
-            Return Tokenize("UPDATE " & items(targetAt).Text & setClause & " FROM " & from.ToString() & If(conditions.Count = 0, "", " WHERE " & String.Join(" AND ", conditions)))
+            Return Tokenize("UPDATE " & target & setClause & " FROM " & from.ToString() & If(conditions.Count = 0, "", " WHERE " & String.Join(" AND ", conditions)))
+        End Function
+
+        Private Function WholeNumberColumns(ByVal table As String) As HashSet(Of String)
+            Dim names As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+            Using cmd As New SqliteCommand("PRAGMA table_info(" & table & ")", m_db)
+                Using r As SqliteDataReader = cmd.ExecuteReader()
+                    While r.Read()
+                        Dim t As Type = ClrType(Convert.ToString(r("type"), Inv))
+                        If t Is GetType(Integer) OrElse t Is GetType(Short) OrElse t Is GetType(Byte) Then names.Add(CStr(r("name")))
+                    End While
+                End Using
+            End Using
+            Return names
         End Function
 
         ''' <summary>One table or derived table of a join, with how it was joined to those before it.</summary>
@@ -606,7 +628,7 @@ Namespace Global.System.Data.OleDb
             If value Is Nothing Then Return DBNull.Value
             If TypeOf value Is Boolean Then Return If(CBool(value), 1L, 0L)
             If TypeOf value Is DateTime Then Return CDate(value).ToString("yyyy-MM-dd HH:mm:ss", Inv)
-            If TypeOf value Is Single Then Return CDbl(CDec(value))
+            If TypeOf value Is Single Then Return Double.Parse(CSng(value).ToString("R", Inv), Inv)
             If TypeOf value Is Decimal Then Return CDbl(value)
             Return value
         End Function

@@ -1,0 +1,18 @@
+CREATE TABLE MODSIMInfo (Info_Item String, Info_Value String);
+INSERT INTO MODSIMInfo VALUES ('Active Network', 'C:\GEODSS\ArkBase.xy');
+CREATE TABLE Modsim_Demands (MOD_Name String, MOD_Number Integer, HydroID Integer, MOD_SeepCoeff Single, MOD_Output Single);
+INSERT INTO Modsim_Demands VALUES ('Catlin', 11, 101, 0.2, 950);
+INSERT INTO Modsim_Demands VALUES ('FortLyon', 12, 102, 0.3, 1200);
+INSERT INTO Modsim_Demands VALUES ('Rocky Ford', 13, 103, 0.25, 600);
+CREATE TABLE MODSIM_SYNC_Network_LINK (Name String, FromNode String, ToNode String, ANNReturn String);
+INSERT INTO MODSIM_SYNC_Network_LINK VALUES ('Ark1', 'Pueblo', 'Catlin', 'True');
+CREATE TABLE GEODSS_Scenarios (ScenarioName String, EXE_Active YESNO, DepercFrac Single, ANNModule String, WQModule String, JMRTransport String, JMRTranportMeasConc String, CalibMode String, WQCalibMode String, UseCalibNet String, CalibNetName String, MODFLOWSolution String, MODFLOWQualityOuput String, MODFLOWRiverFile String, GWR_ANNFilesPath String, GWR_ANNBaseName String, RTrans_ANNFilesPath String, RTrans_ANNBaseName String, VertDrainage YESNO, Rech_ANNFilesPath String, Rech_ANNBaseName String, ChnLoss_ANNFilesPath String, ChnLoss_ANNBaseName String, GWR_ANNBaseNameTRIB String);
+INSERT INTO GEODSS_Scenarios VALUES ('Base', True, 0.3, 'ON', 'ON', 'ON', 'OFF', 'OFF', 'OFF', 'ON', 'Calib', 'C:\GEODSS\MODFLOW\ark40.ccf', '', 'C:\GEODSS\MODFLOW\ark.riv', 'C:\GEODSS\ANN', 'ArkGW', '', '', False, '', '', '', '', 'ArkGWTrib');
+CREATE TABLE GEODSS_Ark_Scenarios_Canals (ScenarioName String, CanalName String, Rech_Red Integer, Seep_Red Integer);
+INSERT INTO GEODSS_Ark_Scenarios_Canals VALUES ('Base', 'Catlin', 10, 25);
+INSERT INTO GEODSS_Ark_Scenarios_Canals VALUES ('Base', 'FortLyon', 0, 0);
+INSERT INTO GEODSS_Ark_Scenarios_Canals VALUES ('Base', 'Rocky Ford', 5, 0);
+CREATE TABLE GEODSS_Ark_Scenarios_BAreas (ScenarioName String, AreaID String, Drain_Int Integer, Pump_Incr Integer);
+INSERT INTO GEODSS_Ark_Scenarios_BAreas VALUES ('Base', '1', 0, 0);
+INSERT INTO GEODSS_Ark_Scenarios_BAreas VALUES ('Base', '2', 0, 20);
+INSERT INTO GEODSS_Ark_Scenarios_BAreas VALUES ('Base', '3', 15, 0);

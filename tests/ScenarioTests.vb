@@ -1,0 +1,230 @@
+Imports Melvorix.GEODSS.ANNGeoInputs
+Imports Melvorix.GEODSS.ANNGeoInputs.Example
+
+''' <summary>
+''' The scenario manager's screen jobs (S1-S8), on the sample project, with the control on a form
+''' as the host shows it, used through its controls.
+''' </summary>
+Public Class ScenarioTests
+    Implements IDisposable
+
+    Private ReadOnly dir As String = TestFiles.NewFolder()
+    Private ReadOnly project As String = Path.Combine(dir, "ArkDataModel.mdb")
+    Private ReadOnly wells As String = Path.Combine(dir, "Wells.mdb")
+    Private ReadOnly window As New Form
+    Private manager As ArkScenariosManager
+    Private ReadOnly selected As New List(Of String)
+
+    Public Sub New()
+        Program.LoadScript(project, "project.sql")
+        Program.LoadScript(wells, "wells.sql")
+    End Sub
+
+    Private Sub Open()
+        manager = New ArkScenariosManager
+        AddHandler manager.changeSelectedScenario, Sub(name) selected.Add(name)
+        window.Controls.Clear()
+        window.Controls.Add(manager)
+        window.Show()
+        manager.InitializeProject(project, wells, "PumpingWells", "", "")
+    End Sub
+
+    Private Sub OpenAndSelectBase()
+        Open()
+        Find(Of ComboBox)("ComboBoxActScenario").SelectedItem = "Base"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        window.Dispose()
+    End Sub
+
+    Private Function Find(Of T As Control)(ByVal name As String) As T
+        Return Dialogs.AllControls(manager).OfType(Of T)().Single(Function(c) c.Name = name)
+    End Function
+
+    ''' <summary>Brings the button's tab to the front, as a user must, and clicks it.</summary>
+    Private Sub Click(ByVal name As String)
+        Dim button As Button = Find(Of Button)(name)
+        Dim parent As Control = button.Parent
+        While parent IsNot Nothing
+            If TypeOf parent Is TabPage Then CType(parent.Parent, TabControl).SelectedTab = CType(parent, TabPage)
+            parent = parent.Parent
+        End While
+        button.PerformClick()
+    End Sub
+
+    Private Function Shown(ByVal grid As String) As DataRowView()
+        Return CType(Find(Of DataGrid)(grid).DataSource, DataView).Cast(Of DataRowView)().ToArray()
+    End Function
+
+    Private Function Stored(ByVal file As String, ByVal sql As String) As DataRow()
+        Return New MyDBUtils(file).GetTableFromDB(sql, "T").Select()
+    End Function
+
+    ''' <summary>Creates a scenario through the New Scenario dialog; returns the messages shown.</summary>
+    Private Function NewScenario(ByVal name As String, Optional ByVal cancel As Boolean = False) As List(Of String)
+        Return Dialogs.Answering(Sub() Click("ButtonnewScenario"), handler:=
+            Function(f)
+                If Not TypeOf f Is NewScenario Then Return False
+                Dialogs.AllControls(f).OfType(Of TextBox)().Single().Text = name
+                Dialogs.AllControls(f).OfType(Of Button)().First(Function(b) b.Text = If(cancel, "Cancel", "Create")).PerformClick()
+                Return True
+            End Function)
+    End Function
+
+    <Fact>
+    Public Sub S1_OpensTheProjectAndShowsTheSelectedScenario()
+        Open()
+        Assert.Equal("C:\GEODSS\ArkBase.xy", manager.baseNet)
+        Dim combo As ComboBox = Find(Of ComboBox)("ComboBoxActScenario")
+        Assert.Equal({"Base"}, combo.Items.Cast(Of String)().ToArray())
+        ' The columns the scenario queries write are added to the data model.
+        Assert.Equal(GetType(Single), New MyDBUtils(project).GetTableFromDB("SELECT * FROM Modsim_Demands", "D").Columns("MOD_SeepRed").DataType)
+        Assert.True(New MyDBUtils(wells).GetTableFromDB("SELECT * FROM PumpingWells", "W").Columns.Contains("MOD_PumpInc"))
+
+        combo.SelectedItem = "Base"
+        Assert.Equal({"Base"}, selected)
+        Assert.Equal(3, Shown("DataGridCanals").Length)
+        Assert.Equal(3, Shown("DataGridAreas").Length)
+        Assert.Equal(0.3F, Shown("DataGridScnPrefs").Single()("DepercFrac"))
+        Assert.Equal("C:\GEODSS\MODFLOW\ark40.ccf", Find(Of TextBox)("MODFLOWFileNameLabel").Text)
+        Assert.Equal("ArkGWTrib", Find(Of TextBox)("TextBoxGWR_ANNBaseNameTRIB").Text)
+    End Sub
+
+    <Fact>
+    Public Sub S2_NewScenarioGetsCanalAndAreaRows()
+        OpenAndSelectBase()
+        Assert.Empty(NewScenario("Wet"))
+        Assert.Equal({"Base", "Wet"}, Find(Of ComboBox)("ComboBoxActScenario").Items.Cast(Of String)().ToArray())
+        Assert.Equal("Wet", selected.Last())
+        Assert.Equal({"Catlin", "FortLyon", "Rocky Ford"}, Shown("DataGridCanals").Select(Function(r) CStr(r("CanalName"))).ToArray())
+        Assert.Equal(Enumerable.Range(1, 20).Select(Function(i) CStr(i)).ToArray(), Shown("DataGridAreas").Select(Function(r) CStr(r("AreaID"))).ToArray())
+        Assert.Equal(20, Stored(project, "SELECT * FROM GEODSS_Ark_Scenarios_BAreas WHERE ScenarioName = 'Wet'").Length)
+
+        ' A name that exists is refused, and Cancel adds nothing.
+        Assert.Equal("Scenario Creation Failed.  The name already exist in the project." & vbNewLine & "  Select a different name", NewScenario("base").Single())
+        Assert.Empty(NewScenario("Dry", cancel:=True))
+        Assert.Equal(2, manager.scenariosTable.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub S2_ScenarioTablesAreBuiltWhenAbsent()
+        Dim db As New MyDBUtils(project)
+        For Each table As String In {"GEODSS_Scenarios", "GEODSS_Ark_Scenarios_Canals", "GEODSS_Ark_Scenarios_BAreas"}
+            db.DeleteExistingTables(table)
+        Next
+        Open()
+        Assert.Empty(Find(Of ComboBox)("ComboBoxActScenario").Items)
+        NewScenario("First")
+        Dim row As DataRow = Stored(project, "SELECT * FROM GEODSS_Scenarios").Single()
+        Assert.Equal({"First", True, 0.0F, "ON", False}, {row("ScenarioName"), row("EXE_Active"), row("DepercFrac"), row("UseCalibNet"), row("VertDrainage")})
+        Assert.Equal(3, Stored(project, "SELECT * FROM GEODSS_Ark_Scenarios_Canals").Length)
+    End Sub
+
+    <Fact>
+    Public Sub S3_DeletesTheScenarioOnlyWhenConfirmed()
+        OpenAndSelectBase()
+        Assert.Equal({"Do you want to delete the scenario: Base"}, Dialogs.Answering(Sub() Click("ButtonDelScenario"), "No"))
+        Assert.Equal(3, Shown("DataGridCanals").Length)
+
+        Dialogs.Answering(Sub() Click("ButtonDelScenario"), "Yes")
+        Assert.Empty(Find(Of ComboBox)("ComboBoxActScenario").Items)
+        Assert.Equal(0, manager.scenariosTable.Rows.Count)
+        Click("ButtonSaveScenario")
+        Assert.Empty(Stored(project, "SELECT * FROM GEODSS_Ark_Scenarios_Canals"))
+    End Sub
+
+    <Fact>
+    Public Sub S4_SavedScenarioReopensWithItsValues()
+        OpenAndSelectBase()
+        Shown("DataGridScnPrefs").Single().Row("DepercFrac") = 0.45F
+        Find(Of TextBox)("TextBoxGWR_ANNBaseName").Text = "Ark2"
+        Shown("DataGridAreas").First(Function(r) CStr(r("AreaID")) = "3").Row("Drain_Int") = 40
+        Click("ButtonSaveScenario")
+
+        OpenAndSelectBase()
+        Assert.Equal(0.45F, Shown("DataGridScnPrefs").Single()("DepercFrac"))
+        Assert.Equal("Ark2", Find(Of TextBox)("TextBoxGWR_ANNBaseName").Text)
+        Assert.Equal(40, Shown("DataGridAreas").First(Function(r) CStr(r("AreaID")) = "3")("Drain_Int"))
+    End Sub
+
+    <Fact>
+    Public Sub S5_AppliesConstantsToTheCheckedPractices()
+        OpenAndSelectBase()
+        Find(Of CheckBox)("CheckBoxPumpScenario").Checked = True
+        Find(Of TextBox)("TextBoxPumpPercentScenario").Text = "15"
+        Find(Of CheckBox)("CheckBoxSeepageScenario").Checked = True
+        Find(Of TextBox)("TextBoxSeepRedScenario").Text = "30"
+        Find(Of TextBox)("TextBoxRechPercentScenario").Text = "99"
+        Click("ButtonApplyCnst")
+
+        Assert.Equal({15, 15, 15}, Shown("DataGridAreas").Select(Function(r) CInt(r("Pump_Incr"))).ToArray())
+        Assert.Equal({0, 0, 15}, Shown("DataGridAreas").Select(Function(r) CInt(r("Drain_Int"))).ToArray())
+        Assert.Equal({30, 30, 30}, Shown("DataGridCanals").Select(Function(r) CInt(r("Seep_Red"))).ToArray())
+        Assert.Equal({10, 0, 5}, Shown("DataGridCanals").Select(Function(r) CInt(r("Rech_Red"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub S6_ImportsCanalReductionsFromTheDataModel()
+        Dim db As New MyDBUtils(project)
+        db.DeleteExistingTables("Modsim_Demands")
+        Dim demands As DataTable = Table("Modsim_Demands", "MOD_Name:String MOD_SeepRed:Single MOD_RechRed:Single",
+                                         {"Catlin", 0.29F, 0.1F}, {"FortLyon", DBNull.Value, 0.5F})
+        db.CreateTableInDB(demands)
+        db.InsertValuesInDBTable(demands)
+        OpenAndSelectBase()
+        Click("ButtonCanalsImport")
+
+        Dim canals As DataRowView() = Shown("DataGridCanals")
+        Assert.Equal({29, 10, 0, 5}, {canals(0)("Seep_Red"), canals(0)("Rech_Red"), canals(2)("Seep_Red"), canals(2)("Rech_Red")}.Cast(Of Integer)())
+        Assert.True(IsDBNull(canals(1)("Seep_Red")))
+    End Sub
+
+    <Fact>
+    Public Sub S7_ExportsTheScenarioToTheDataModelAndWells()
+        OpenAndSelectBase()
+        Dialogs.Answering(Sub() Click("ButtonCanalsExport"), "No")
+        Assert.True(IsDBNull(Stored(project, "SELECT * FROM Modsim_Demands WHERE MOD_Name = 'Catlin'").Single()("MOD_SeepRed")))
+
+        Dialogs.Answering(Sub() Click("ButtonCanalsExport"), "Yes")
+        Dim demands As DataRow() = Stored(project, "SELECT * FROM Modsim_Demands ORDER BY MOD_Name")
+        Assert.Equal({0.25F, 0.0F, 0.0F}, demands.Select(Function(r) r("MOD_SeepRed")).Cast(Of Single)())
+        Assert.Equal({0.1F, 0.0F, 0.05F}, demands.Select(Function(r) r("MOD_RechRed")).Cast(Of Single)())
+        Assert.Equal({0.2F, 0.2F, 0.0F}, Stored(wells, "SELECT * FROM PumpingWells ORDER BY IDENT").Select(Function(r) r("MOD_PumpInc")).Cast(Of Single)())
+    End Sub
+
+    <Fact>
+    Public Sub S8_SettingsAreStoredInTheScenarioAndReadBack()
+        OpenAndSelectBase()
+        Dim scenario As DataRow = manager.m_ActScenario
+        Find(Of TextBox)("TextBoxChnLoss_Basename").Text = "Loss1"
+        Find(Of CheckBox)("CheckBoxIrrigPumping").Checked = True
+        Assert.Equal({"Loss1", True}, {scenario("ChnLoss_ANNBaseName"), scenario("VertDrainage")})
+
+        Dim folder As String = TestFiles.NewFolder()
+        Dim ccf As String = Path.Combine(folder, "run40.ccf")
+        File.WriteAllText(ccf, "")
+        Dialogs.Answering(Sub() Click("Button1"), handler:=Function(f) Dialogs.ChooseFolder(f, folder))
+        Dialogs.Answering(Sub() Click("ButtonBrowseMODFLOWSolution"), handler:=Function(f) Dialogs.ChooseFile(f, ccf))
+        Assert.Equal(folder, Find(Of TextBox)("TextBoxRech_ANNPath").Text)
+        Assert.Equal(folder, scenario("Rech_ANNFilesPath"))
+        Assert.Equal(ccf, manager.GetMODFLOWSolutionFile())
+        Assert.Equal("C:\GEODSS\MODFLOW\ark.riv", manager.GetMODFLOWRiverFile())
+        Assert.Equal("", manager.GetMODFLOWQualityFile())
+
+        ' The calibration network is kept as a suffix of the base network's name when it is one.
+        Assert.Equal("C:\GEODSS\ArkBase_Calib.xy", manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.Calibration))
+        Assert.Equal("C:\GEODSS\ArkBase_Base_Prev.xy", manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.PrevBaseNetwork))
+        manager.PutMODSIMNetPath("C:\GEODSS\ArkBase_Dry.xy")
+        Assert.Equal("Dry", scenario("CalibNetName"))
+        manager.PutMODSIMNetPath("D:\other\net.xy")
+        Assert.Equal("D:\other\net.xy", scenario("CalibNetName"))
+        NewScenario("Wet")
+        manager.AssignALLCalibNets()
+        Assert.Equal({"Wet", "Wet"}, manager.scenariosTable.Select().Select(Function(r) r("CalibNetName")).ToArray())
+
+        manager.m_ActScenario("CalibNetName") = DBNull.Value
+        Dim ex As Exception = Assert.Throws(Of Exception)(Function() manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.BaseNetwork))
+        Assert.Equal("Calibration network Name is not defined.  Process stopped.", ex.Message)
+    End Sub
+End Class
