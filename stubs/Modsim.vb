@@ -1,29 +1,55 @@
-' Stand-in for the river network model that hosts this code (Melvorix.Modsim): the model, its
-' nodes, links, time series and time steps, with the members that src calls.
+' Stand-in for the river network model that hosts this code (Melvorix.Modsim): an in-memory model
+' that the host builds, with its nodes and links by name, link flows, the nodes' demand and inflow
+' time series, the time steps, and the shared message and error events; members that src calls,
+' and those the host needs to build it.
 Namespace Melvorix.Modsim.ModsimModel
     Public Enum TypeIndexes
         StartDates
         ModsimTimeStepIndex
     End Enum
 
+    Public Delegate Sub GlobalMessageHandler(ByVal msg As String)
+
     Public Class Model
         Public mInfo As New ModelInfo
         Public TimeStepManager As New TimeStepManager
+        Private ReadOnly nodes As New Dictionary(Of String, Node)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly links As New Dictionary(Of String, Link)(StringComparer.OrdinalIgnoreCase)
 
+        Public Shared Event OnMessageGlobal As GlobalMessageHandler
+        Public Shared Event OnErrorGlobal As GlobalMessageHandler
+
+        Public Function AddNode(ByVal name As String) As Node
+            Dim n As New Node With {.name = name}
+            nodes(name) = n
+            Return n
+        End Function
+
+        Public Function AddLink(ByVal name As String) As Link
+            Dim l As New Link
+            links(name) = l
+            Return l
+        End Function
+
+        ''' <summary>The node of that name, or Nothing.</summary>
         Public Function FindNode(ByVal name As String) As Node
-            Throw New NotImplementedException("Melvorix.Modsim Model.FindNode stand-in")
+            Dim n As Node = Nothing
+            nodes.TryGetValue(name, n)
+            Return n
         End Function
 
         Public Function FindLink(ByVal name As String) As Link
-            Throw New NotImplementedException("Melvorix.Modsim Model.FindLink stand-in")
+            Dim l As Link = Nothing
+            links.TryGetValue(name, l)
+            Return l
         End Function
 
         Public Shared Sub FireOnMessageGlobal(ByVal msg As String)
-            Throw New NotImplementedException("Melvorix.Modsim Model.FireOnMessageGlobal stand-in")
+            RaiseEvent OnMessageGlobal(msg)
         End Sub
 
         Public Shared Sub FireOnErrorGlobal(ByVal msg As String)
-            Throw New NotImplementedException("Melvorix.Modsim Model.FireOnErrorGlobal stand-in")
+            RaiseEvent OnErrorGlobal(msg)
         End Sub
     End Class
 
@@ -31,28 +57,46 @@ Namespace Melvorix.Modsim.ModsimModel
         Public CurrentModelTimeStepIndex As Integer
     End Class
 
+    ''' <summary>The model's time steps, each from its start date up to its end date.</summary>
     Public Class TimeStepManager
-        Public noModelTimeSteps As Integer
+        Private ReadOnly starts As New List(Of Date)
+        Private ReadOnly ends As New List(Of Date)
+
+        Public Sub AddTimeStep(ByVal startDate As Date, ByVal endDate As Date)
+            starts.Add(startDate)
+            ends.Add(endDate)
+        End Sub
+
+        Public ReadOnly Property noModelTimeSteps As Integer
+            Get
+                Return starts.Count
+            End Get
+        End Property
 
         Public Function Index2Date(ByVal index As Integer, ByVal type As TypeIndexes) As Date
-            Throw New NotImplementedException("Melvorix.Modsim TimeStepManager.Index2Date stand-in")
+            Return starts(index)
         End Function
 
         Public Function Index2EndDate(ByVal index As Integer, ByVal type As TypeIndexes) As Date
-            Throw New NotImplementedException("Melvorix.Modsim TimeStepManager.Index2EndDate stand-in")
+            Return ends(index)
         End Function
     End Class
 
     Public Class Node
         Public name As String
-        Public Tag As Object
+        Public Tag As Object = New NodeQuality
         Public m As New NodeSeries
         Public mnInfo As New NodeInfo
     End Class
 
+    ''' <summary>What the host keeps in a node's Tag: its water-quality inputs.</summary>
+    Public Class NodeQuality
+        Public InflowConcentration As TimeSeries
+    End Class
+
     Public Class NodeSeries
-        Public adaDemandsM As TimeSeries
-        Public adaInflowsM As TimeSeries
+        Public adaDemandsM As New TimeSeries(False)
+        Public adaInflowsM As New TimeSeries(False)
     End Class
 
     Public Class NodeInfo
@@ -68,19 +112,25 @@ Namespace Melvorix.Modsim.ModsimModel
         Public flow As Long
     End Class
 
+    ''' <summary>A series of (Date, Value) rows.</summary>
     Public Class TimeSeries
         Public VariesByYear As Boolean
+        Private m_table As DataTable
 
         Public Sub New(ByVal variesByYear As Boolean)
             Me.VariesByYear = variesByYear
+            m_table = New DataTable("TimeSeries")
+            m_table.Columns.Add("Date", GetType(Date))
+            m_table.Columns.Add("Value", GetType(Double))
         End Sub
 
+        ''' <summary>A copy of the series' rows.</summary>
         Public Function GetTable() As DataTable
-            Throw New NotImplementedException("Melvorix.Modsim TimeSeries.GetTable stand-in")
+            Return m_table.Copy()
         End Function
 
         Public Sub SetTable(ByVal table As DataTable)
-            Throw New NotImplementedException("Melvorix.Modsim TimeSeries.SetTable stand-in")
+            m_table = table.Copy()
         End Sub
     End Class
 End Namespace

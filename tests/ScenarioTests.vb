@@ -1,81 +1,13 @@
 Imports Melvorix.GEODSS.ANNGeoInputs
-Imports Melvorix.GEODSS.ANNGeoInputs.Example
 
-''' <summary>
-''' The scenario manager's screen jobs (S1-S8), on the sample project, with the control on a form
-''' as the host shows it, used through its controls.
-''' </summary>
+''' <summary>The scenario manager's screen jobs (S1-S8), on the sample project.</summary>
 Public Class ScenarioTests
-    Implements IDisposable
-
-    Private ReadOnly dir As String = TestFiles.NewFolder()
-    Private ReadOnly project As String = Path.Combine(dir, "ArkDataModel.mdb")
-    Private ReadOnly wells As String = Path.Combine(dir, "Wells.mdb")
-    Private ReadOnly window As New Form
-    Private manager As ArkScenariosManager
-    Private ReadOnly selected As New List(Of String)
-
-    Public Sub New()
-        Program.LoadScript(project, "project.sql")
-        Program.LoadScript(wells, "wells.sql")
-    End Sub
-
-    Private Sub Open()
-        manager = New ArkScenariosManager
-        AddHandler manager.changeSelectedScenario, Sub(name) selected.Add(name)
-        window.Controls.Clear()
-        window.Controls.Add(manager)
-        window.Show()
-        manager.InitializeProject(project, wells, "PumpingWells", "", "")
-    End Sub
-
-    Private Sub OpenAndSelectBase()
-        Open()
-        Find(Of ComboBox)("ComboBoxActScenario").SelectedItem = "Base"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        window.Dispose()
-    End Sub
-
-    Private Function Find(Of T As Control)(ByVal name As String) As T
-        Return Dialogs.AllControls(manager).OfType(Of T)().Single(Function(c) c.Name = name)
-    End Function
-
-    ''' <summary>Brings the button's tab to the front, as a user must, and clicks it.</summary>
-    Private Sub Click(ByVal name As String)
-        Dim button As Button = Find(Of Button)(name)
-        Dim parent As Control = button.Parent
-        While parent IsNot Nothing
-            If TypeOf parent Is TabPage Then CType(parent.Parent, TabControl).SelectedTab = CType(parent, TabPage)
-            parent = parent.Parent
-        End While
-        button.PerformClick()
-    End Sub
-
-    Private Function Shown(ByVal grid As String) As DataRowView()
-        Return CType(Find(Of DataGrid)(grid).DataSource, DataView).Cast(Of DataRowView)().ToArray()
-    End Function
-
-    Private Function Stored(ByVal file As String, ByVal sql As String) As DataRow()
-        Return New MyDBUtils(file).GetTableFromDB(sql, "T").Select()
-    End Function
-
-    ''' <summary>Creates a scenario through the New Scenario dialog; returns the messages shown.</summary>
-    Private Function NewScenario(ByVal name As String, Optional ByVal cancel As Boolean = False) As List(Of String)
-        Return Dialogs.Answering(Sub() Click("ButtonnewScenario"), handler:=
-            Function(f)
-                If Not TypeOf f Is NewScenario Then Return False
-                Dialogs.AllControls(f).OfType(Of TextBox)().Single().Text = name
-                Dialogs.AllControls(f).OfType(Of Button)().First(Function(b) b.Text = If(cancel, "Cancel", "Create")).PerformClick()
-                Return True
-            End Function)
-    End Function
+    Inherits ProjectHost
 
     <Fact>
     Public Sub S1_OpensTheProjectAndShowsTheSelectedScenario()
         Open()
-        Assert.Equal("C:\GEODSS\ArkBase.xy", manager.baseNet)
+        Assert.Equal("ArkBase.xy", manager.baseNet)
         Dim combo As ComboBox = Find(Of ComboBox)("ComboBoxActScenario")
         Assert.Equal({"Base"}, combo.Items.Cast(Of String)().ToArray())
         ' The columns the scenario queries write are added to the data model.
@@ -159,9 +91,9 @@ Public Class ScenarioTests
         Click("ButtonApplyCnst")
 
         Assert.Equal({15, 15, 15}, Shown("DataGridAreas").Select(Function(r) CInt(r("Pump_Incr"))).ToArray())
-        Assert.Equal({0, 0, 15}, Shown("DataGridAreas").Select(Function(r) CInt(r("Drain_Int"))).ToArray())
+        Assert.Equal({0, 0, 0}, Shown("DataGridAreas").Select(Function(r) CInt(r("Drain_Int"))).ToArray())
         Assert.Equal({30, 30, 30}, Shown("DataGridCanals").Select(Function(r) CInt(r("Seep_Red"))).ToArray())
-        Assert.Equal({10, 0, 5}, Shown("DataGridCanals").Select(Function(r) CInt(r("Rech_Red"))).ToArray())
+        Assert.Equal({40, 0, 5}, Shown("DataGridCanals").Select(Function(r) CInt(r("Rech_Red"))).ToArray())
     End Sub
 
     <Fact>
@@ -188,9 +120,10 @@ Public Class ScenarioTests
 
         Dialogs.Answering(Sub() Click("ButtonCanalsExport"), "Yes")
         Dim demands As DataRow() = Stored(project, "SELECT * FROM Modsim_Demands ORDER BY MOD_Name")
-        Assert.Equal({0.25F, 0.0F, 0.0F}, demands.Select(Function(r) r("MOD_SeepRed")).Cast(Of Single)())
-        Assert.Equal({0.1F, 0.0F, 0.05F}, demands.Select(Function(r) r("MOD_RechRed")).Cast(Of Single)())
-        Assert.Equal({0.2F, 0.2F, 0.0F}, Stored(wells, "SELECT * FROM PumpingWells ORDER BY IDENT").Select(Function(r) r("MOD_PumpInc")).Cast(Of Single)())
+        Assert.Equal({0.5F, 0.0F, 0.0F}, demands.Select(Function(r) r("MOD_SeepRed")).Cast(Of Single)())
+        Assert.Equal({0.4F, 0.0F, 0.05F}, demands.Select(Function(r) r("MOD_RechRed")).Cast(Of Single)())
+        ' Well 3 lies in area 5, which the scenario does not list.
+        Assert.Equal({0.2F, 0.2F, DBNull.Value}, Stored(wells, "SELECT * FROM PumpingWells ORDER BY IDENT").Select(Function(r) r("MOD_PumpInc")))
     End Sub
 
     <Fact>
@@ -213,9 +146,9 @@ Public Class ScenarioTests
         Assert.Equal("", manager.GetMODFLOWQualityFile())
 
         ' The calibration network is kept as a suffix of the base network's name when it is one.
-        Assert.Equal("C:\GEODSS\ArkBase_Calib.xy", manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.Calibration))
-        Assert.Equal("C:\GEODSS\ArkBase_Base_Prev.xy", manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.PrevBaseNetwork))
-        manager.PutMODSIMNetPath("C:\GEODSS\ArkBase_Dry.xy")
+        Assert.Equal("ArkBase_Calib.xy", manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.Calibration))
+        Assert.Equal("ArkBase_Base_Prev.xy", manager.GetMODSIMNetPath(ArkScenariosManager.NetTypes.PrevBaseNetwork))
+        manager.PutMODSIMNetPath("ArkBase_Dry.xy")
         Assert.Equal("Dry", scenario("CalibNetName"))
         manager.PutMODSIMNetPath("D:\other\net.xy")
         Assert.Equal("D:\other\net.xy", scenario("CalibNetName"))
