@@ -58,6 +58,22 @@ Public Class DbTests
     End Sub
 
     <Fact>
+    Public Sub DeleteTableInDBDropsTheTableWhenAllowed()
+        Dim file As String = Path.Combine(dir, "net.mdb")
+        Dim db As MyDBUtils = NewDatabase(file, Table("Links", "A:String"), Table("Nodes", "B:String"))
+        Dim failed As Boolean
+        Assert.Equal({"table LINKS found in the database.  Do you want to overwrite the table?"},
+                     Dialogs.Answering(Sub() dbutilities.DeleteTableInDB(file, "LINKS", False, failed), "No"))
+        Assert.True(failed)
+        dbutilities.DeleteTableInDB(file, "LINKS", True, failed)
+        Assert.False(failed)
+        Assert.Equal({"Nodes"}, db.GetAvailableTables().Cast(Of String)().ToArray())
+
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() dbutilities.DeleteTableInDB(Path.Combine(dir, "none.mdb"), "Links"))
+        Assert.StartsWith("unable to create MODSIM table in Database. ", ex.Message)
+    End Sub
+
+    <Fact>
     Public Sub MissingFileGivesNothingAfterItsMessage()
         Dim db As New MyDBUtils(Path.Combine(dir, "none.mdb"))
         Dim result As DataTable = New DataTable
