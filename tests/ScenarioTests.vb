@@ -141,6 +141,10 @@ Public Class ScenarioTests
         Dialogs.Answering(Sub() Click("ButtonBrowseMODFLOWSolution"), handler:=Function(f) Dialogs.ChooseFile(f, ccf))
         Assert.Equal(folder, Find(Of TextBox)("TextBoxRech_ANNPath").Text)
         Assert.Equal(folder, scenario("Rech_ANNFilesPath"))
+        scenario("Rech_ANNFilesPath") = ""
+        manager.RadioButtonRech_ANN.Checked = True
+        manager.RadioButtonRech_Anal.Checked = True
+        Assert.Equal(folder, scenario("Rech_ANNFilesPath"))
         Assert.Equal(ccf, manager.GetMODFLOWSolutionFile())
         Assert.Equal("C:\GEODSS\MODFLOW\ark.riv", manager.GetMODFLOWRiverFile())
         Assert.Equal("", manager.GetMODFLOWQualityFile())
