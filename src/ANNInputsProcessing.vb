@@ -466,7 +466,7 @@ Public Class ANNInputsProcessing
                 Loop
                 ' Releasing the cursors frees their hold on the geodatabase before the next search
                 ' or a later edit of the same tables.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pump)
+                If System.Runtime.InteropServices.Marshal.IsComObject(pump) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pump)
             End If
             bufferent = bufferCursor.NextFeature
             If Not m_Progressbar Is Nothing Then
@@ -474,7 +474,7 @@ Public Class ANNInputsProcessing
             End If
         Loop
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(bufferCursor)
+        If System.Runtime.InteropServices.Marshal.IsComObject(bufferCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(bufferCursor)
         If Not m_Progressbar Is Nothing Then
             m_Progressbar.Value = 0
         End If

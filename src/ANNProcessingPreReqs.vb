@@ -260,7 +260,7 @@ Public Class ANNProcessingPreReqs
                 Loop
                 ' The filtered cursor is released on every buffer so cursors do not pile up over
                 ' the loop.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(myfilteredCursor)
+                If System.Runtime.InteropServices.Marshal.IsComObject(myfilteredCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(myfilteredCursor)
             End If
             m_pFeat = m_pCursor.NextFeature
         Loop

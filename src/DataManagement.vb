@@ -16,6 +16,23 @@ Public Class DataManagement
 
     Friend WithEvents TextBoxRasterPrestring As System.Windows.Forms.TextBox
     Friend WithEvents TextBoxPrecipitationDatabase As System.Windows.Forms.TextBox
+    Private m_app As ESRI.ArcGIS.Framework.IApplication
+
+    ''' <summary>
+    ''' The form of the host's application, whose map holds the layers the settings name.
+    ''' </summary>
+    Public Sub New(ByVal m_app As ESRI.ArcGIS.Framework.IApplication)
+        Me.New()
+        Me.m_app = m_app
+
+        ' The precipitation rasters' table prefix and database, on the Precipitation tab.
+        TextBoxRasterPrestring = New System.Windows.Forms.TextBox With {.Name = "TextBoxRasterPrestring", .Location = New System.Drawing.Point(152, 120), .Size = New System.Drawing.Size(144, 20)}
+        TextBoxPrecipitationDatabase = New System.Windows.Forms.TextBox With {.Name = "TextBoxPrecipitationDatabase", .Location = New System.Drawing.Point(152, 144), .Size = New System.Drawing.Size(144, 20)}
+        TabPageNEXRAD.Controls.Add(New System.Windows.Forms.Label With {.Text = "Raster Table Prefix", .Location = New System.Drawing.Point(8, 122), .AutoSize = True})
+        TabPageNEXRAD.Controls.Add(New System.Windows.Forms.Label With {.Text = "Precipitation Database", .Location = New System.Drawing.Point(8, 146), .AutoSize = True})
+        TabPageNEXRAD.Controls.Add(TextBoxRasterPrestring)
+        TabPageNEXRAD.Controls.Add(TextBoxPrecipitationDatabase)
+    End Sub
 
     ''' <summary>
     ''' The ANN input buffers database: the working directory joined to its file name.
@@ -26,12 +43,41 @@ Public Class DataManagement
         End Get
     End Property
 
+    ''' <summary>
+    ''' The database file behind the named layer of the map, or "" when the map has no such layer.
+    ''' </summary>
     Public Function GetDBNameForLayer(ByVal layerName As String) As String
-        Throw New NotImplementedException("DataManagement.GetDBNameForLayer needs the GIS host")
+        Dim layer As ESRI.ArcGIS.Carto.IFeatureLayer = GISUtilities.GetLayer(m_app, layerName, True)
+        If layer Is Nothing Then Return ""
+        Return CType(layer.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset).Workspace.PathName
     End Function
 
+    ''' <summary>
+    ''' The table behind the named layer of the map, or "" when the map has no such layer.
+    ''' </summary>
     Public Function GetDBTableNameForLayer(ByVal layerName As String) As String
-        Throw New NotImplementedException("DataManagement.GetDBTableNameForLayer needs the GIS host")
+        Dim layer As ESRI.ArcGIS.Carto.IFeatureLayer = GISUtilities.GetLayer(m_app, layerName, True)
+        If layer Is Nothing Then Return ""
+        Return CType(layer.FeatureClass, ESRI.ArcGIS.Geodatabase.IDataset).Name
     End Function
+
+    Private Sub ButtonBrowseWorkingDir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonBrowseWorkingDir.Click
+        Dim folderDialog As New System.Windows.Forms.FolderBrowserDialog
+        If folderDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+            ' The buffers database name is joined to this folder, so it ends with a separator.
+            OutPath.Text = folderDialog.SelectedPath & IO.Path.DirectorySeparatorChar
+        End If
+    End Sub
+
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        Dim fileDialog As New System.Windows.Forms.OpenFileDialog With {.Filter = "Personal Geodatabase (*.mdb)|*.mdb"}
+        If fileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+            TextBoxBuffersDatabase.Text = IO.Path.GetFileName(fileDialog.FileName)
+        End If
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Me.Close()
+    End Sub
 
 End Class

@@ -23,6 +23,7 @@ Public MustInherit Class ProjectHost
         Program.LoadScript(wells, "wells.sql")
         Program.LoadScript(timeSeries, "timeseries.sql")
         Program.LoadScript(Path.Combine(dir, "ArkBase_CalibOUTPUT.mdb"), "output.sql")
+        Program.LoadScript(Path.Combine(dir, "buffers.mdb"), "buffers.sql")
         Directory.SetCurrentDirectory(dir)
     End Sub
 

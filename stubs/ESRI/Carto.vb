@@ -86,16 +86,6 @@ Namespace ESRI.ArcGIS.Carto
         Function Intersect(ByVal inputTable As ITable, ByVal useSelectedInput As Boolean, ByVal overlayTable As ITable, ByVal useSelectedOverlay As Boolean, ByVal tolerance As Double, ByVal outputName As IFeatureClassName) As IFeatureClass
     End Interface
 
-    Public Class FeatureLayer
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Carto.FeatureLayer stand-in")
-        End Sub
-    End Class
-
-    Public Class FeatureLayerClass
-        Inherits FeatureLayer
-    End Class
-
     Public Class RasterLayerClass
         Public Sub New()
             Throw New NotImplementedException("ESRI.ArcGIS.Carto.RasterLayerClass stand-in")

@@ -43,21 +43,3 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         End Sub
     End Class
 End Namespace
-
-Namespace ESRI.ArcGIS.DataSourcesGDB
-    Public Class AccessWorkspaceFactory
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory stand-in")
-        End Sub
-    End Class
-
-    Public Class AccessWorkspaceFactoryClass
-        Inherits AccessWorkspaceFactory
-    End Class
-
-    Public Class SdeWorkspaceFactory
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.DataSourcesGDB.SdeWorkspaceFactory stand-in")
-        End Sub
-    End Class
-End Namespace

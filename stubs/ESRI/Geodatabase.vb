@@ -15,7 +15,9 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriFieldType
         esriFieldTypeInteger = 1
+        esriFieldTypeDouble = 3
         esriFieldTypeString = 4
+        esriFieldTypeDate = 5
         esriFieldTypeOID = 6
         esriFieldTypeGeometry = 7
     End Enum
@@ -87,6 +89,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IWorkspace
+        ReadOnly Property PathName As String
         ReadOnly Property ConnectionProperties As IPropertySet
         ReadOnly Property Datasets(ByVal datasetType As esriDatasetType) As IEnumDataset
     End Interface
@@ -149,6 +152,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IDataset
+        ReadOnly Property Workspace As IWorkspace
         ReadOnly Property Category As String
         Sub Delete()
         ReadOnly Property Name As String
@@ -238,38 +242,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Class WorkspaceName
         Public Sub New()
             Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.WorkspaceName stand-in")
-        End Sub
-    End Class
-
-    Public Class SpatialFilter
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.SpatialFilter stand-in")
-        End Sub
-    End Class
-
-    Public Class SpatialFilterClass
-        Inherits SpatialFilter
-    End Class
-
-    Public Class Field
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.Field stand-in")
-        End Sub
-    End Class
-
-    Public Class FieldClass
-        Inherits Field
-    End Class
-
-    Public Class FieldsClass
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.FieldsClass stand-in")
-        End Sub
-    End Class
-
-    Public Class GeometryDef
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.GeometryDef stand-in")
         End Sub
     End Class
 

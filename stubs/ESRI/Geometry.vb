@@ -1,5 +1,10 @@
-' Stand-in for the GIS host program's ESRI.ArcGIS.Geometry: points, envelopes, geometry
-' collections and spatial references, with the members that src calls.
+' Stand-in for the GIS host program's ESRI.ArcGIS.Geometry: points, geometry bags and the shapes
+' of features, with the members that src calls. Spatial tests, distances, areas and lengths are
+' handed to NetTopologySuite.
+Imports NetTopologySuite.Geometries
+Imports NetTopologySuite.IO
+Imports NtsGeometry = NetTopologySuite.Geometries.Geometry
+
 Namespace ESRI.ArcGIS.Geometry
     Public Enum esriGeometryType
         esriGeometryNull = 0
@@ -45,23 +50,123 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface ILinearUnit
     End Interface
 
-    ''' <summary>A point: its coordinates as the host keeps them.</summary>
+    ''' <summary>The geometry of a feature: a polyline, a polygon or a point read from its WKT.</summary>
+    Public Class Shape
+        Implements IGeometry, IProximityOperator
+
+        Friend ReadOnly Nts As NtsGeometry
+
+        Friend Sub New(ByVal nts As NtsGeometry)
+            Me.Nts = nts
+        End Sub
+
+        Public ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
+            Get
+                Return Shapes.TypeOf(Nts)
+            End Get
+        End Property
+
+        Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
+            Return Nts.Distance(Shapes.ToNts(other))
+        End Function
+    End Class
+
     Public Class Point
-        Implements IPoint
+        Implements IPoint, IGeometry, IProximityOperator
 
         Public Property X As Double Implements IPoint.X
         Public Property Y As Double Implements IPoint.Y
+
+        Public ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
+            Get
+                Return esriGeometryType.esriGeometryPoint
+            End Get
+        End Property
 
         Public ReadOnly Property Envelope As IEnvelope Implements IPoint.Envelope
             Get
                 Throw New NotImplementedException("ESRI.ArcGIS.Geometry.Point.Envelope stand-in")
             End Get
         End Property
+
+        Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
+            Return Shapes.ToNts(Me).Distance(Shapes.ToNts(other))
+        End Function
     End Class
 
+    ''' <summary>A collection of geometries, which spatial tests read as their union.</summary>
     Public Class GeometryBag
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geometry.GeometryBag stand-in")
+        Implements IGeometryCollection, IGeometry
+
+        Friend ReadOnly Members As New List(Of IGeometry)
+
+        Public Sub AddGeometry(ByVal geometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IGeometryCollection.AddGeometry
+            Members.Add(geometry)
         End Sub
+
+        Public ReadOnly Property Geometry(ByVal index As Integer) As IGeometry Implements IGeometryCollection.Geometry
+            Get
+                Return Members(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property GeometryCount As Integer Implements IGeometryCollection.GeometryCount
+            Get
+                Return Members.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
+            Get
+                Return esriGeometryType.esriGeometryNull
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>Between the stand-in's geometries, NetTopologySuite's and their WKT text.</summary>
+    Public NotInheritable Class Shapes
+        Private Shared ReadOnly Factory As New GeometryFactory
+
+        Public Shared Function FromWkt(ByVal wkt As String) As IGeometry
+            If String.IsNullOrEmpty(wkt) Then Return Nothing
+            Dim g As NtsGeometry = New WKTReader().Read(wkt)
+            If TypeOf g Is NetTopologySuite.Geometries.Point Then
+                Return New Point With {.X = g.Coordinate.X, .Y = g.Coordinate.Y}
+            End If
+            Return New Shape(g)
+        End Function
+
+        Public Shared Function ToWkt(ByVal geometry As IGeometry) As String
+            If geometry Is Nothing Then Return Nothing
+            Return ToNts(geometry).AsText()
+        End Function
+
+        Friend Shared Function ToNts(ByVal geometry As IGeometry) As NtsGeometry
+            If TypeOf geometry Is Shape Then Return CType(geometry, Shape).Nts
+            If TypeOf geometry Is Point Then
+                Dim p As Point = CType(geometry, Point)
+                Return Factory.CreatePoint(New Coordinate(p.X, p.Y))
+            End If
+            If TypeOf geometry Is GeometryBag Then
+                Dim parts As NtsGeometry() = CType(geometry, GeometryBag).Members.Select(AddressOf ToNts).ToArray()
+                Return If(parts.Length = 1, parts(0), NetTopologySuite.Operation.Union.UnaryUnionOp.Union(parts))
+            End If
+            Throw New NotImplementedException("ESRI.ArcGIS.Geometry stand-in: " & geometry.GetType().Name)
+        End Function
+
+        Friend Shared Function [TypeOf](ByVal g As NtsGeometry) As esriGeometryType
+            If TypeOf g Is NetTopologySuite.Geometries.Point Then Return esriGeometryType.esriGeometryPoint
+            If TypeOf g Is ILineal Then Return esriGeometryType.esriGeometryPolyline
+            If TypeOf g Is IPolygonal Then Return esriGeometryType.esriGeometryPolygon
+            Return esriGeometryType.esriGeometryNull
+        End Function
+
+        Public Shared Function Length(ByVal geometry As IGeometry) As Double
+            Return If(geometry Is Nothing, 0, ToNts(geometry).Length)
+        End Function
+
+        Public Shared Function Area(ByVal geometry As IGeometry) As Double
+            Return If(geometry Is Nothing, 0, ToNts(geometry).Area)
+        End Function
     End Class
 End Namespace

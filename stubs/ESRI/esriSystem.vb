@@ -22,9 +22,19 @@ Namespace ESRI.ArcGIS.esriSystem
     End Interface
 
     Public Class PropertySet
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.esriSystem.PropertySet stand-in")
+        Implements IPropertySet
+
+        Private ReadOnly m_values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+
+        Public Sub SetProperty(ByVal name As String, ByVal value As Object) Implements IPropertySet.SetProperty
+            m_values(name) = value
         End Sub
+
+        Public Function GetProperty(ByVal name As String) As Object
+            Dim value As Object = Nothing
+            m_values.TryGetValue(name, value)
+            Return value
+        End Function
     End Class
 
     Public Class UID
