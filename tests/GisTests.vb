@@ -4,7 +4,7 @@ Imports Melvorix.GEODSS.ANNGeoInputs.Example
 
 ''' <summary>
 ''' The ANN input jobs in the GIS host (A1-A3, A7, D1), on the sample project's layers as the
-''' example host maps them: buffers 02_1, 02_2 (south), 02_3 and 03_1 (north) of 1000 m each.
+''' example host maps them: buffers 2_1, 2_2 (south), 2_3 and 3_1 (north) of 1000 m each.
 ''' </summary>
 Public Class GisTests
     Inherits ProjectHost
@@ -39,11 +39,11 @@ Public Class GisTests
         OpenPreReqs()
         PreReq(Of Button)("ButtonAssignGridID").PerformClick()
 
-        Assert.Equal({"02_3", "03_1", Nothing}, Column(project, "Modsim_Demands", "BufferID"))
-        Assert.Equal({"02_1", "02_2", Nothing}, Column(project, "Modsim_NonStorage", "BufferID"))
-        Assert.Equal({"02_2"}, Column(project, "Modsim_Gauges", "BufferID"))
+        Assert.Equal({"2_3", "3_1", Nothing}, Column(project, "Modsim_Demands", "BufferID"))
+        Assert.Equal({"2_1", "2_2", Nothing}, Column(project, "Modsim_NonStorage", "BufferID"))
+        Assert.Equal({"2_2"}, Column(project, "Modsim_Gauges", "BufferID"))
         Dim sync As DataRow() = Stored(project, "SELECT * FROM MODSIM_SYNC_Network_NODE ORDER BY NodeName")
-        Assert.Equal({"02_3", "03_1", Nothing, "02_1", "02_2"}, sync.Select(Function(r) If(IsDBNull(r("BufferID")), Nothing, r("BufferID"))))
+        Assert.Equal({"2_3", "3_1", Nothing, "2_1", "2_2"}, sync.Select(Function(r) If(IsDBNull(r("BufferID")), Nothing, r("BufferID"))))
         Assert.Equal(GetType(Integer), New MyDBUtils(project).GetTableFromDB("SELECT * FROM MODSIM_SYNC_Network_NODE", "N").Columns("ClassID").DataType)
         Assert.True(PreReq(Of CheckBox)("CheckBoxPreR_NodesIDAssigned").Checked)
     End Sub
@@ -54,15 +54,15 @@ Public Class GisTests
         PreReq(Of Button)("ButtonAssignPumping").PerformClick()
 
         ' Well 3 lies outside every buffer.
-        Assert.Equal({"02_1", "02_2", Nothing}, Column(wells, "PumpingWells", "BufferID_All"))
-        Assert.Equal({"02_1", "02_2", Nothing}, Column(wells, "PumpingWells", "BufferID_ModelClipped"))
+        Assert.Equal({"2_1", "2_2", Nothing}, Column(wells, "PumpingWells", "BufferID_All"))
+        Assert.Equal({"2_1", "2_2", Nothing}, Column(wells, "PumpingWells", "BufferID_ModelClipped"))
         Assert.Equal({"2", "2", "5"}, Column(wells, "PumpingWells", "MOD_AreaID"))
         Assert.True(PreReq(Of CheckBox)("CheckBoxPreR_Pumping").Checked)
 
         Dim processing As New ANNInputsProcessing(settings)
         processing.UpdatePumpingWellsBufferID(ANNInputsProcessing.TableTypes.All)
         processing.GeneratePumpsAreaIDs()
-        Assert.Equal({"02_1", "02_2", Nothing}, Column(wells, "PumpingWells", "BufferID"))
+        Assert.Equal({"2_1", "2_2", Nothing}, Column(wells, "PumpingWells", "BufferID"))
         Assert.Equal({"2", "2", "0"}, Column(wells, "PumpingWells", "MOD_AreaID"))
     End Sub
 

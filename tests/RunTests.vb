@@ -99,7 +99,7 @@ Public Class RunTests
         ' 1 to 11 March: ten of March's 31 days.
         manager.AdjustDataModelVariables(#3/1/2010#, #3/11/2010#, ArkScenariosManager.AdjustType.Full_Init, 1)
         Dim pumped As DataTable = manager.GetPumpingWellsSummaryTable()
-        Assert.Equal(100.0, CDbl(pumped.Select("BufferID = '02_1'")(0)("Pump_Total")), 6)
+        Assert.Equal(100.0, CDbl(pumped.Select("BufferID = '2_1'")(0)("Pump_Total")), 6)
         Assert.Equal(1200.0, Demand("Catlin", "MOD_BaseOutput"))
         ' (310 + 310) wells of demand 101 raised 20%, for 10 of 31 days.
         Assert.Equal(40.0, Demand("Catlin", "MOD_AddPumping"), 4)
@@ -109,13 +109,13 @@ Public Class RunTests
 
         ' 20 February to 5 March: 9/28 of February and 4/31 of March.
         manager.AdjustDataModelVariables(#2/20/2010#, #3/5/2010#, ArkScenariosManager.AdjustType.Full_Init, 0)
-        Assert.Equal(310 * 9 / 28.0 + 310 * 4 / 31.0, CDbl(manager.GetPumpingWellsSummaryTable().Select("BufferID = '02_1'")(0)("Pump_Total")), 4)
+        Assert.Equal(310 * 9 / 28.0 + 310 * 4 / 31.0, CDbl(manager.GetPumpingWellsSummaryTable().Select("BufferID = '2_1'")(0)("Pump_Total")), 4)
         Assert.Equal(186 * 9 / 28.0 + 124 * 4 / 31.0, Demand("Catlin", "MOD_AddPumping"), 4)
         Assert.Equal(1000.0, Demand("Catlin", "MOD_BaseOutput"))
 
         ' A normal iteration keeps the buffer pumping and takes the step's base flows.
         manager.AdjustDataModelVariables(#3/1/2010#, #3/11/2010#, ArkScenariosManager.AdjustType.Normal_Iteration, 1)
-        Assert.Equal(310 * 9 / 28.0 + 310 * 4 / 31.0, CDbl(manager.GetPumpingWellsSummaryTable().Select("BufferID = '02_1'")(0)("Pump_Total")), 4)
+        Assert.Equal(310 * 9 / 28.0 + 310 * 4 / 31.0, CDbl(manager.GetPumpingWellsSummaryTable().Select("BufferID = '2_1'")(0)("Pump_Total")), 4)
         Assert.Equal(1200.0, Demand("Catlin", "MOD_BaseOutput"))
     End Sub
 
