@@ -90,6 +90,91 @@ Public Class GisTests
     End Sub
 
     <Fact>
+    Public Sub A4_BufferInputsFromTheBuffersDatabase()
+        Dim processing As New ANNInputsProcessing(settings)
+        Dim report As New List(Of String)
+        AddHandler processing.message, Sub(msg) report.Add(msg)
+        processing.setActiveBufferTables(ANNInputsProcessing.TableTypes.All)
+        Dim demands As DataTable = Table("Demands", "HydroID:Int32 MOD_Output:Single MOD_AdjSeep:Single MOD_SeepRed:Single MOD_RechRed:Single",
+                                         {101, 950, 0.2F, 0.5F, 0.4F}, {102, 1200, 0.3F, 0, 0})
+
+        ' Demand 101 irrigates 220000 of its 280000 m2 in buffer 2_3; demand 102 all of its fields in 3_1.
+        Assert.Equal(950 * 220000 / 280000.0, processing.AveDiversionPerArea("2_3", demands), 3)
+        Assert.Equal((950 * 60000 / 280000.0 + 1200) / 2, processing.AveDiversionPerArea("3_1", demands), 3)
+        Assert.Equal({360.0F, 0.0F, 0.0F}, processing.AveSeepPerRetArea("3_1", demands))
+        Dim recharge As Single() = processing.AveRechPerRetArea("2_3", demands, 0.3F)
+        Assert.Equal(0.3 * 0.5 / (1 - 0.5 * 0.3) * 950 * 0.8 * 220000 / 280000, recharge(0), 2)
+        Assert.Equal(0.4F, recharge(1))
+        Dim pumped As DataTable = Table("BufferPumped", "BufferID:String Pump_Total:Double Pump_No:Int32", {"2_1", 100.0, 2})
+        Dim pumping As Single() = processing.CalcPumpingInputValues("2_1", pumped, 0.2F)
+        Assert.Equal(120.0, pumping(0), 4)
+        Assert.Equal(2.0F, pumping(1))
+        Assert.Equal({0.0F, 0.0F, 0.0F}, processing.CalcPumpingInputValues("9_9", pumped, 0.2F))
+        Assert.Equal(0.22F, processing.BufferAreaCalculation("2_3"), 5)
+        Assert.True(processing.CheckDiffBuffAreas(3))
+        Assert.False(processing.CheckDiffBuffAreas(2))
+
+        ' Flows of the non-demand links within grid 2 or crossing its edge: (10 + 30) / 2.
+        Dim links As DataTable = Table("Links", "LinkName:String FromGridID:Int32 ToGridID:Int32 FromNodeType:String Flow:Double",
+                                       {"A", 2, 2, "NonStorage", 10.0}, {"B", 2, 2, "Demand", 99.0}, {"C", 3, 2, "NonStorage", 30.0}, {"D", 3, 3, "NonStorage", 50.0})
+        Assert.Equal(20.0F, processing.AveFlowPerRetArea(2, links))
+        Dim model As New Melvorix.Modsim.ModsimModel.Model
+        model.AddLink("A").mlInfo.flow = 12
+        model.AddLink("C").mlInfo.flow = 32
+        Assert.Equal(22.0F, processing.AveFlowPerRetArea(2, links, model, False))
+
+        Dim precipitation As MyDBUtils = NewDatabase(Path.Combine(dir, "precipitation.mdb"), Table("PrecAllM03012010", "BUFFERID:String MEAN:Double", {"2_2_3", 0.05}))
+        processing.InitializeTSRasterPrecipitation(#3/1/2010#, "Monthly")
+        Assert.Equal(50000.0F, processing.CalcBufferPrecipitation(2, "2_3", 1000000), 1)
+        processing.InitializeTSRasterPrecipitation(#4/1/2010#, "Monthly")
+        Assert.Equal(0.0F, processing.CalcBufferPrecipitation(2, "2_3", 1000000))
+        Assert.Contains("    ** Precipitation table: PrecAllM04012010 doesn't exist. Precipitation will be ignored.", report)
+
+        Assert.Equal({2.5, 1.0, 1350.5F, 250.0F, 1400.0F, 1380.0F, 1360.0F, 0.25F},
+                     {processing.GetStreamLength("2", ANNInputsProcessing.StreamType.MainRiver), processing.GetBufferArea("2_1"), processing.GetStreamElevation("2"), processing.GetBCanalLength("2", "2"),
+                      processing.GetBufferElevation("2_3"), processing.GetBufferCanalsElevation("2_3"), processing.GetBufferWBodiesElevation("2_3"), processing.GetBufferWBodiesArea("2_3")}.Select(Function(v) CDbl(v)).Select(Function(v) Math.Round(v, 4)))
+        Assert.Equal(45, processing.GetBCells("2")(0)("Cell"))
+        Assert.Equal(0.0F, processing.GetBufferElevation("9_9"))
+        Assert.Contains("        Elevation not found BufferID = 9_9", report)
+    End Sub
+
+    <Fact>
+    Public Sub A5_RecalculatesFieldsAndCanalsByBuffer()
+        Dim processing As New ANNInputsProcessing(settings)
+        ' A new irrigated field of demand 102 in buffer 2_1, and a canal across buffers 2_1 and 2_2.
+        Dim fields As ESRI.ArcGIS.Geodatabase.IFeatureClass = dbutilities.OpenAccessDatabase(project).OpenFeatureClass("IrrigatedFields")
+        Dim field As ESRI.ArcGIS.Geodatabase.IFeatureBuffer = fields.CreateFeatureBuffer()
+        field.Value(field.Fields.FindField("DemandID")) = 102
+        field.Shape = ESRI.ArcGIS.Geometry.Shapes.FromWkt("POLYGON ((100 100, 400 100, 400 300, 100 300, 100 100))")
+        fields.Insert(True).InsertFeature(field)
+        Dim canals As ESRI.ArcGIS.Geodatabase.IFeatureClass = dbutilities.OpenAccessDatabase(project).OpenFeatureClass("Modsim_Canals")
+        Dim canal As ESRI.ArcGIS.Geodatabase.IFeatureBuffer = canals.CreateFeatureBuffer()
+        canal.Value(canal.Fields.FindField("DemandID")) = 102
+        canal.Value(canal.Fields.FindField("SeepagePerc")) = 0.4
+        canal.Shape = ESRI.ArcGIS.Geometry.Shapes.FromWkt("LINESTRING (500 500, 1500 500)")
+        canals.Insert(True).InsertFeature(canal)
+        Dim buffers As ESRI.ArcGIS.Carto.IFeatureLayer = GISUtilities.GetLayer(app, "All_Buffers_FC")
+
+        Assert.True(processing.RecalculateIrrigatedFields(buffers, app, settings, "BFieldsAll"))
+        processing.setActiveBufferTables(ANNInputsProcessing.TableTypes.All)
+        Assert.Equal(0.06F, processing.BufferAreaCalculation("2_1"), 5)
+        Assert.Equal(0.22F, processing.BufferAreaCalculation("2_3"), 5)
+        Dim demands As DataTable = Table("Demands", "HydroID:Int32 MOD_Output:Single", {101, 950}, {102, 1200})
+        Assert.Equal(1200 * 60000 / 240000.0F, processing.AveDiversionPerArea("2_1", demands), 3)
+
+        ' Unlike the fields, the canals' output class must be new.
+        processing.RecalculateBCanals(buffers, app, settings, "BCanalsRecalc")
+        Dim pieces As DataRow() = Stored(Path.Combine(dir, "buffers.mdb"), "SELECT * FROM BCanalsRecalc WHERE DemandID = 102 ORDER BY BufferID")
+        Assert.Equal({"2_1", "2_2", "3_1"}, pieces.Select(Function(r) r("BufferID")))
+        Assert.Equal({500.0, 500.0, 800.0}, pieces.Select(Function(r) Math.Round(CDbl(r("Shape_Length")), 6)))
+
+        Dialogs.AllControls(settings).OfType(Of ComboBox)().Single(Function(c) c.Name = "ComboBoxBFields").Text = ""
+        Dim result As Boolean = True
+        Assert.Equal({"Irrigated fileds layer not specified"}, Dialogs.Answering(Sub() result = processing.RecalculateIrrigatedFields(buffers, app, settings, "BFieldsAll")))
+        Assert.False(result)
+    End Sub
+
+    <Fact>
     Public Sub D1_DataManagementSettingsReachTheAnnInputs()
         Dim folder As String = TestFiles.NewFolder()
         settings.Show()

@@ -92,9 +92,4 @@ Namespace ESRI.ArcGIS.Carto
         End Sub
     End Class
 
-    Public Class BasicGeoprocessor
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Carto.BasicGeoprocessor stand-in")
-        End Sub
-    End Class
 End Namespace

@@ -233,18 +233,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property Width As Integer
     End Interface
 
-    Public Class FeatureClassName
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.FeatureClassName stand-in")
-        End Sub
-    End Class
-
-    Public Class WorkspaceName
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.WorkspaceName stand-in")
-        End Sub
-    End Class
-
     Public Class DblPnt
         Public Sub New()
             Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.DblPnt stand-in")

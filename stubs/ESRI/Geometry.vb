@@ -161,6 +161,21 @@ Namespace ESRI.ArcGIS.Geometry
             Return esriGeometryType.esriGeometryNull
         End Function
 
+        ''' <summary>Where two shapes meet, in the first one's dimension; Nothing where they do not.</summary>
+        Public Shared Function Intersection(ByVal first As IGeometry, ByVal second As IGeometry) As IGeometry
+            If first Is Nothing OrElse second Is Nothing Then Return Nothing
+            Dim a As NtsGeometry = ToNts(first)
+            Dim parts As New List(Of NtsGeometry)
+            Dim meet As NtsGeometry = a.Intersection(ToNts(second))
+            For i As Integer = 0 To meet.NumGeometries - 1
+                If meet.GetGeometryN(i).Dimension = a.Dimension AndAlso Not meet.GetGeometryN(i).IsEmpty Then parts.Add(meet.GetGeometryN(i))
+            Next
+            If parts.Count = 0 Then Return Nothing
+            Dim piece As NtsGeometry = Factory.BuildGeometry(parts)
+            If TypeOf piece Is NetTopologySuite.Geometries.Point Then Return New Point With {.X = piece.Coordinate.X, .Y = piece.Coordinate.Y}
+            Return New Shape(piece)
+        End Function
+
         Public Shared Function Length(ByVal geometry As IGeometry) As Double
             Return If(geometry Is Nothing, 0, ToNts(geometry).Length)
         End Function
