@@ -1440,7 +1440,7 @@ ShellError:
                 For l = 1 To Me.Nlay
                     ' CInt(True) is -1 in Visual Basic, so active cells are stored as -1 and
                     ' inactive ones as 0.
-                    feature.Value(feature.Fields.FindField("Active_Cell_" & l)) = CInt(Me.activeCells(l)(feature.Value(inactiveField)))
+                    feature.Value(feature.Fields.FindField("Active_Cell_" & l)) = CInt(Me.activeCells(l)(feature.Value(inactiveField) - 1))
                     feature.Store()
                     iFeatureCursor.Flush()
 

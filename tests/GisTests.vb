@@ -174,6 +174,57 @@ Public Class GisTests
         Assert.False(result)
     End Sub
 
+    ''' <summary>A feature class of the given shapes in a new geodatabase, with a Cell number each.</summary>
+    Private Function Layer(ByVal name As String, ByVal type As ESRI.ArcGIS.Geometry.esriGeometryType, ParamArray wkt() As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
+        Dim file As String = Path.Combine(dir, name & ".mdb")
+        NewDatabase(file)
+        Dim fields As New ESRI.ArcGIS.Geodatabase.FieldsClass
+        fields.AddField(New ESRI.ArcGIS.Geodatabase.Field With {.Name = "Cell", .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger})
+        fields.AddField(New ESRI.ArcGIS.Geodatabase.Field With {.Name = "SHAPE", .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeGeometry, .GeometryDef = New ESRI.ArcGIS.Geodatabase.GeometryDef With {.GeometryType = type}})
+        Dim fc As ESRI.ArcGIS.Geodatabase.IFeatureClass = dbutilities.OpenAccessDatabase(file).CreateFeatureClass(name, fields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, "SHAPE", "")
+        For i As Integer = 0 To wkt.Length - 1
+            Dim buffer As ESRI.ArcGIS.Geodatabase.IFeatureBuffer = fc.CreateFeatureBuffer()
+            buffer.Value(buffer.Fields.FindField("Cell")) = i + 1
+            buffer.Shape = ESRI.ArcGIS.Geometry.Shapes.FromWkt(wkt(i))
+            fc.Insert(True).InsertFeature(buffer)
+        Next
+        CType(app.Document, ESRI.ArcGIS.ArcMapUI.MxDocument).MapList(0).AddLayer(New ESRI.ArcGIS.Carto.FeatureLayer With {.Name = name, .FeatureClass = fc})
+        Return fc
+    End Function
+
+    <Fact>
+    Public Sub M5_GridCellsGetActiveFlagsAndSelections()
+        ' Two rows of three 100 m cells, numbered from the bottom left.
+        Dim cells As New List(Of String)
+        For c As Integer = 0 To 5
+            cells.Add(String.Format("POLYGON (({0} {1}, {2} {1}, {2} {3}, {0} {3}, {0} {1}))", (c Mod 3) * 100, (c \ 3) * 100, (c Mod 3) * 100 + 100, (c \ 3) * 100 + 100))
+        Next
+        Dim grid As ESRI.ArcGIS.Geodatabase.IFeatureClass = Layer("Grid", ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, cells.ToArray())
+        File.WriteAllLines(Path.Combine(dir, "grid.bas"), {"title", "title", "         2         2         3", "options", "0", "INTERNAL 1 (FREE) 3", "1 1 0 ", "1 0 1 ", "INTERNAL 1 (FREE) 3", "0 0 0 ", "1 1 1 ", "  -999.0", "INTERNAL 1.0 (FREE) 3"})
+        Dim m As New MODFLOWUtil
+        m.AssignFileName(Path.Combine(dir, "grid.bas"), True)
+        m.SetInactiveCellsFlag(grid)
+        Dim flags As DataRow() = Stored(Path.Combine(dir, "Grid.mdb"), "SELECT * FROM Grid ORDER BY Cell")
+        Assert.Equal({-1, -1, 0, -1, 0, -1}, flags.Select(Function(r) CInt(r("Active_Cell_1"))))
+        Assert.Equal({0, 0, 0, -1, -1, -1}, flags.Select(Function(r) CInt(r("Active_Cell_2"))))
+
+        ' The bottom row, a point in cell 5 and a line along the bottom row, as selections.
+        Dim shapes As ESRI.ArcGIS.Geodatabase.IFeatureClass = Layer("Selections", ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon,
+            "POLYGON ((0 0, 300 0, 300 100, 0 100, 0 0))", "POLYGON ((140 140, 160 140, 160 160, 140 160, 140 140))", "LINESTRING (50 50, 250 50)", "POLYGON ((50 10, 150 10, 150 90, 50 90, 50 10))")
+        Dim cursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor = shapes.Search(Nothing, False)
+        Dim f As ESRI.ArcGIS.Geodatabase.IFeature() = {cursor.NextFeature(), cursor.NextFeature(), cursor.NextFeature(), cursor.NextFeature()}
+        Dim selected = Function(feature As ESRI.ArcGIS.Geodatabase.IFeature, type As String) MODFLOWUtil.GetIntersectCells(app, {feature}, "SHAPE", type, "Grid").Select(Function(r) CInt(r("Cell"))).ToArray()
+        Assert.Equal({1, 2, 3}, selected(f(0), "Contains"))
+        Assert.Equal({4, 5, 6}, selected(f(0), "Touches"))
+        Assert.Equal({5}, selected(f(1), "Within"))
+        Assert.Equal({1, 2, 3}, selected(f(2), "Crosses"))
+        Assert.Equal({1, 2}, selected(f(3), "Overlaps"))
+        Assert.Equal({1, 2, 3, 4, 5, 6}, selected(f(0), "Intersects"))
+        Dim table As DataTable = MODFLOWUtil.GetIntersectCellsTable(app, {f(1), f(3)}, "SHAPE", "Intersects", "Grid", "Cell > 1")
+        Assert.Equal({2, 5}, table.Select().Select(Function(r) CInt(r("Cell"))))
+        Assert.Equal(10000.0, table.Rows(0)("Shape_Area"))
+    End Sub
+
     <Fact>
     Public Sub D1_DataManagementSettingsReachTheAnnInputs()
         Dim folder As String = TestFiles.NewFolder()
