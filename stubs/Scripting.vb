@@ -20,15 +20,20 @@ Namespace Scripting
         End Function
 
         Public Function FileExists(ByVal FileSpec As String) As Boolean
-            Return File.Exists(FileSpec)
+            Return File.Exists(Local(FileSpec))
         End Function
 
         Public Function FolderExists(ByVal FolderSpec As String) As Boolean
-            Return Directory.Exists(FolderSpec)
+            Return Directory.Exists(Local(FolderSpec))
         End Function
 
         Public Sub DeleteFile(ByVal FileSpec As String, Optional ByVal Force As Boolean = False)
-            File.Delete(FileSpec)
+            File.Delete(Local(FileSpec))
         End Sub
+
+        ''' <summary>A Windows path as this machine's file system names it.</summary>
+        Private Shared Function Local(ByVal path As String) As String
+            Return path.Replace("\"c, IO.Path.DirectorySeparatorChar)
+        End Function
     End Class
 End Namespace

@@ -176,18 +176,7 @@ Public Class GisTests
 
     ''' <summary>A feature class of the given shapes in a new geodatabase, with a Cell number each.</summary>
     Private Function Layer(ByVal name As String, ByVal type As ESRI.ArcGIS.Geometry.esriGeometryType, ParamArray wkt() As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
-        Dim file As String = Path.Combine(dir, name & ".mdb")
-        NewDatabase(file)
-        Dim fields As New ESRI.ArcGIS.Geodatabase.FieldsClass
-        fields.AddField(New ESRI.ArcGIS.Geodatabase.Field With {.Name = "Cell", .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger})
-        fields.AddField(New ESRI.ArcGIS.Geodatabase.Field With {.Name = "SHAPE", .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeGeometry, .GeometryDef = New ESRI.ArcGIS.Geodatabase.GeometryDef With {.GeometryType = type}})
-        Dim fc As ESRI.ArcGIS.Geodatabase.IFeatureClass = dbutilities.OpenAccessDatabase(file).CreateFeatureClass(name, fields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, "SHAPE", "")
-        For i As Integer = 0 To wkt.Length - 1
-            Dim buffer As ESRI.ArcGIS.Geodatabase.IFeatureBuffer = fc.CreateFeatureBuffer()
-            buffer.Value(buffer.Fields.FindField("Cell")) = i + 1
-            buffer.Shape = ESRI.ArcGIS.Geometry.Shapes.FromWkt(wkt(i))
-            fc.Insert(True).InsertFeature(buffer)
-        Next
+        Dim fc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassOf(Path.Combine(dir, name & ".mdb"), name, type, wkt)
         CType(app.Document, ESRI.ArcGIS.ArcMapUI.MxDocument).MapList(0).AddLayer(New ESRI.ArcGIS.Carto.FeatureLayer With {.Name = name, .FeatureClass = fc})
         Return fc
     End Function

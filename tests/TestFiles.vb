@@ -1,3 +1,5 @@
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
 Imports Melvorix.GEODSS.ANNGeoInputs
 
 ''' <summary>Scratch folders, and databases written the way the program writes them.</summary>
@@ -31,5 +33,21 @@ Public Module TestFiles
             db.InsertValuesInDBTable(t)
         Next
         Return db
+    End Function
+
+    ''' <summary>A feature class in the geodatabase file (made when absent), with a Cell number a shape.</summary>
+    Public Function FeatureClassOf(ByVal file As String, ByVal name As String, ByVal type As esriGeometryType, ParamArray wkt() As String) As IFeatureClass
+        If Not IO.File.Exists(file) Then NewDatabase(file)
+        Dim fields As New FieldsClass
+        fields.AddField(New Field With {.Name = "Cell", .Type = esriFieldType.esriFieldTypeInteger})
+        fields.AddField(New Field With {.Name = "SHAPE", .Type = esriFieldType.esriFieldTypeGeometry, .GeometryDef = New GeometryDef With {.GeometryType = type}})
+        Dim fc As IFeatureClass = dbutilities.OpenAccessDatabase(file).CreateFeatureClass(name, fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "SHAPE", "")
+        For i As Integer = 0 To wkt.Length - 1
+            Dim buffer As IFeatureBuffer = fc.CreateFeatureBuffer()
+            buffer.Value(buffer.Fields.FindField("Cell")) = i + 1
+            buffer.Shape = Shapes.FromWkt(wkt(i))
+            fc.Insert(True).InsertFeature(buffer)
+        Next
+        Return fc
     End Function
 End Module

@@ -86,10 +86,5 @@ Namespace ESRI.ArcGIS.Carto
         Function Intersect(ByVal inputTable As ITable, ByVal useSelectedInput As Boolean, ByVal overlayTable As ITable, ByVal useSelectedOverlay As Boolean, ByVal tolerance As Double, ByVal outputName As IFeatureClassName) As IFeatureClass
     End Interface
 
-    Public Class RasterLayerClass
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Carto.RasterLayerClass stand-in")
-        End Sub
-    End Class
 
 End Namespace

@@ -52,27 +52,77 @@ Namespace ESRI.ArcGIS.Display
         esriSMSCircle = 0
     End Enum
 
-    Public Class SimpleLineSymbolClass
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Display.SimpleLineSymbolClass stand-in")
+    ''' <summary>
+    ''' The screen display of the host's map: the device frame and visible bounds the host sets.
+    ''' Drawing shows nothing; each geometry drawn is kept, for the host to read.
+    ''' </summary>
+    Public Class ScreenDisplay
+        Implements IScreenDisplay, IDisplayTransformation
+
+        Public Property DeviceFrame As tagRECT Implements IDisplayTransformation.DeviceFrame
+        Public Property VisibleBounds As IEnvelope Implements IDisplayTransformation.VisibleBounds
+        Public ReadOnly Drawn As New List(Of IGeometry)
+        Public Symbol As ISymbol
+
+        Public ReadOnly Property ActiveCache As Short Implements IScreenDisplay.ActiveCache
+            Get
+                Return 0
+            End Get
+        End Property
+
+        Public ReadOnly Property DisplayTransformation As IDisplayTransformation Implements IScreenDisplay.DisplayTransformation
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public Sub StartDrawing(ByVal hDC As Integer, ByVal cacheID As Short) Implements IScreenDisplay.StartDrawing
         End Sub
+
+        Public Sub FinishDrawing() Implements IScreenDisplay.FinishDrawing
+        End Sub
+
+        Public Sub SetSymbol(ByVal symbol As ISymbol) Implements IScreenDisplay.SetSymbol
+            Me.Symbol = symbol
+        End Sub
+
+        Public Sub DrawPoint(ByVal geometry As IGeometry) Implements IScreenDisplay.DrawPoint
+            Drawn.Add(geometry)
+        End Sub
+
+        Public Sub DrawPolyline(ByVal geometry As IGeometry) Implements IScreenDisplay.DrawPolyline
+            Drawn.Add(geometry)
+        End Sub
+
+        Public Sub DrawPolygon(ByVal geometry As IGeometry) Implements IScreenDisplay.DrawPolygon
+            Drawn.Add(geometry)
+        End Sub
+    End Class
+
+    Public Class SimpleLineSymbolClass
+        Implements ISimpleLineSymbol, ISymbol
+
+        Public Property Width As Double Implements ISimpleLineSymbol.Width
+        Public Property ROP2 As esriRasterOpCode Implements ISymbol.ROP2
     End Class
 
     Public Class SimpleFillSymbolClass
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Display.SimpleFillSymbolClass stand-in")
-        End Sub
+        Implements ISimpleFillSymbol, ISymbol
+
+        Public Property Outline As Object Implements ISimpleFillSymbol.Outline
+        Public Property ROP2 As esriRasterOpCode Implements ISymbol.ROP2
     End Class
 
     Public Class SimpleMarkerSymbolClass
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Display.SimpleMarkerSymbolClass stand-in")
-        End Sub
+        Implements ISimpleMarkerSymbol, ISymbol
+
+        Public Property Style As esriSimpleMarkerStyle Implements ISimpleMarkerSymbol.Style
+        Public Property ROP2 As esriRasterOpCode Implements ISymbol.ROP2
     End Class
 
     Public Class RgbColorClass
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Display.RgbColorClass stand-in")
-        End Sub
+        Implements IRgbColor
+
+        Public Property Green As Integer Implements IRgbColor.Green
     End Class
 End Namespace

@@ -32,6 +32,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum rstPixelType
         PT_UNKNOWN = 0
+        PT_FLOAT = 9
     End Enum
 
     Public Interface IFeatureWorkspace
@@ -233,9 +234,4 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property Width As Integer
     End Interface
 
-    Public Class DblPnt
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.Geodatabase.DblPnt stand-in")
-        End Sub
-    End Class
 End Namespace

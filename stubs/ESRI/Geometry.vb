@@ -83,15 +83,59 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
+        ''' <summary>The point's envelope: no width or height, at the point.</summary>
         Public ReadOnly Property Envelope As IEnvelope Implements IPoint.Envelope
             Get
-                Throw New NotImplementedException("ESRI.ArcGIS.Geometry.Point.Envelope stand-in")
+                Return New Envelope With {.XMin = X, .XMax = X, .YMin = Y, .YMax = Y}
             End Get
         End Property
 
         Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
             Return Shapes.ToNts(Me).Distance(Shapes.ToNts(other))
         End Function
+    End Class
+
+    ''' <summary>A rectangle; width and height change it about its centre.</summary>
+    Public Class Envelope
+        Implements IEnvelope, IGeometry
+
+        Public XMin, XMax, YMin, YMax As Double
+
+        Public Property Width As Double Implements IEnvelope.Width
+            Get
+                Return XMax - XMin
+            End Get
+            Set(ByVal value As Double)
+                Dim c As Double = (XMin + XMax) / 2
+                XMin = c - value / 2
+                XMax = c + value / 2
+            End Set
+        End Property
+
+        Public Property Height As Double Implements IEnvelope.Height
+            Get
+                Return YMax - YMin
+            End Get
+            Set(ByVal value As Double)
+                Dim c As Double = (YMin + YMax) / 2
+                YMin = c - value / 2
+                YMax = c + value / 2
+            End Set
+        End Property
+
+        Public Sub CenterAt(ByVal p As IPoint) Implements IEnvelope.CenterAt
+            Dim w As Double = Width, h As Double = Height
+            XMin = p.X - w / 2
+            XMax = p.X + w / 2
+            YMin = p.Y - h / 2
+            YMax = p.Y + h / 2
+        End Sub
+
+        Public ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
+            Get
+                Return esriGeometryType.esriGeometryPolygon
+            End Get
+        End Property
     End Class
 
     ''' <summary>A collection of geometries, which spatial tests read as their union.</summary>
@@ -146,6 +190,10 @@ Namespace ESRI.ArcGIS.Geometry
             If TypeOf geometry Is Point Then
                 Dim p As Point = CType(geometry, Point)
                 Return Factory.CreatePoint(New Coordinate(p.X, p.Y))
+            End If
+            If TypeOf geometry Is Envelope Then
+                Dim e As Envelope = CType(geometry, Envelope)
+                Return Factory.ToGeometry(New NetTopologySuite.Geometries.Envelope(e.XMin, e.XMax, e.YMin, e.YMax))
             End If
             If TypeOf geometry Is GeometryBag Then
                 Dim parts As NtsGeometry() = CType(geometry, GeometryBag).Members.Select(AddressOf ToNts).ToArray()

@@ -141,11 +141,7 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub Refresh() Implements IActiveView.Refresh
         End Sub
 
-        Public ReadOnly Property ScreenDisplay As IScreenDisplay Implements IActiveView.ScreenDisplay
-            Get
-                Throw New NotImplementedException("ESRI.ArcGIS.Carto.Map.ScreenDisplay stand-in")
-            End Get
-        End Property
+        Public Property ScreenDisplay As IScreenDisplay = New ScreenDisplay Implements IActiveView.ScreenDisplay
     End Class
 
     Public Class EnumLayer
@@ -186,7 +182,7 @@ Namespace ESRI.ArcGIS.Carto
 
     ''' <summary>A layer over a feature class.</summary>
     Public Class FeatureLayer
-        Implements ILayer, IFeatureLayer, IGeoFeatureLayer, ITable
+        Implements ILayer, IFeatureLayer, IGeoFeatureLayer, ITable, IIdentify2
 
         Public Property Name As String Implements ILayer.Name, IFeatureLayer.Name
         Public Property FeatureClass As IFeatureClass Implements IFeatureLayer.FeatureClass, IGeoFeatureLayer.FeatureClass
@@ -203,6 +199,35 @@ Namespace ESRI.ArcGIS.Carto
         Public WriteOnly Property SpatialReference As ISpatialReference Implements IFeatureLayer.SpatialReference
             Set(ByVal value As ISpatialReference)
             End Set
+        End Property
+
+        ''' <summary>The features whose shapes meet the geometry, or Nothing when none does.</summary>
+        Public Function Identify(ByVal geometry As IGeometry, ByVal trackCancel As Object) As IArray Implements IIdentify2.Identify
+            Dim filter As New SpatialFilter With {.Geometry = geometry, .SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects}
+            Dim found As New ArrayClass
+            Dim cursor As IFeatureCursor = FeatureClass.Search(filter, False)
+            Dim f As IFeature = cursor.NextFeature
+            While f IsNot Nothing
+                found.Items.Add(New FeatureIdentifyObj(f))
+                f = cursor.NextFeature
+            End While
+            Return If(found.Items.Count = 0, Nothing, found)
+        End Function
+    End Class
+
+    Public Class FeatureIdentifyObj
+        Implements IFeatureIdentifyObj, IRowIdentifyObject
+
+        Private ReadOnly m_feature As IFeature
+
+        Friend Sub New(ByVal feature As IFeature)
+            m_feature = feature
+        End Sub
+
+        Public ReadOnly Property Row As IFeature Implements IRowIdentifyObject.Row
+            Get
+                Return m_feature
+            End Get
         End Property
     End Class
 

@@ -64,15 +64,21 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return Rows(file, "SELECT name FROM sqlite_master WHERE type = 'table' AND name = ? COLLATE NOCASE", table).Count > 0
         End Function
 
-        ''' <summary>The class's ID and shape type, registered when the class is first opened.</summary>
+        ''' <summary>
+        ''' The class's ID, shape type and whether its shapes have M and Z values, registered when
+        ''' the class is first opened.
+        ''' </summary>
         Public Shared Function ClassInfo(ByVal file As String, ByVal table As String) As Object()
             Run(file, "CREATE TABLE IF NOT EXISTS GDB_ObjectClasses (ID INTEGER PRIMARY KEY, Name TEXT COLLATE NOCASE UNIQUE, ShapeType INTEGER)")
-            Dim found As List(Of Object()) = Rows(file, "SELECT ID, ShapeType FROM GDB_ObjectClasses WHERE Name = ?", table)
+            For Each column As String In {"HasM", "HasZ"}
+                If Rows(file, "SELECT 1 FROM pragma_table_info('GDB_ObjectClasses') WHERE name = ?", column).Count = 0 Then Run(file, "ALTER TABLE GDB_ObjectClasses ADD " & column & " BOOLEAN")
+            Next
+            Dim found As List(Of Object()) = Rows(file, "SELECT ID, ShapeType, IFNULL(HasM, 0), IFNULL(HasZ, 0) FROM GDB_ObjectClasses WHERE Name = ?", table)
             If found.Count = 0 Then
                 Dim first As List(Of Object()) = Rows(file, "SELECT SHAPE FROM [" & table & "] WHERE SHAPE IS NOT NULL LIMIT 1")
                 Dim type As esriGeometryType = If(first.Count = 0, esriGeometryType.esriGeometryNull, Shapes.FromWkt(CStr(first(0)(0))).GeometryType)
                 Run(file, "INSERT INTO GDB_ObjectClasses (ID, Name, ShapeType) VALUES ((SELECT IFNULL(max(ID), 0) + 1 FROM GDB_ObjectClasses), ?, ?)", table, CInt(type))
-                found = Rows(file, "SELECT ID, ShapeType FROM GDB_ObjectClasses WHERE Name = ?", table)
+                found = Rows(file, "SELECT ID, ShapeType, IFNULL(HasM, 0), IFNULL(HasZ, 0) FROM GDB_ObjectClasses WHERE Name = ?", table)
             End If
             Return found(0)
         End Function
@@ -127,11 +133,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         ''' <summary>Makes the table of a new feature class from its fields.</summary>
         Public Function CreateFeatureClass(ByVal name As String, ByVal fields As IFields, ByVal clsid As UID, ByVal extclsid As UID, ByVal featureType As esriFeatureType, ByVal shapeFieldName As String, ByVal configKeyword As String) As IFeatureClass Implements IFeatureWorkspace.CreateFeatureClass
             Dim columns As New List(Of String) From {"OBJECTID INTEGER PRIMARY KEY"}
-            Dim shapeType As esriGeometryType = esriGeometryType.esriGeometryNull
+            Dim shape As New GeometryDef
             For i As Integer = 0 To fields.FieldCount - 1
                 Dim f As IField = fields.Field(i)
                 If f.Type = esriFieldType.esriFieldTypeGeometry Then
-                    shapeType = CType(f.GeometryDef, GeometryDef).GeometryType
+                    shape = CType(f.GeometryDef, GeometryDef)
                 ElseIf f.Type <> esriFieldType.esriFieldTypeOID AndAlso Not {"Shape_Length", "Shape_Area"}.Contains(f.Name, StringComparer.OrdinalIgnoreCase) Then
                     columns.Add("[" & f.Name & "] " & Field.SqlType(f.Type))
                 End If
@@ -139,7 +145,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             columns.AddRange({"SHAPE TEXT", "Shape_Length DOUBLE", "Shape_Area DOUBLE"})
             Gdb.Run(File, "CREATE TABLE [" & name & "] (" & String.Join(", ", columns) & ")")
             Gdb.ClassInfo(File, name)
-            Gdb.Run(File, "UPDATE GDB_ObjectClasses SET ShapeType = ? WHERE Name = ?", CInt(shapeType), name)
+            Gdb.Run(File, "UPDATE GDB_ObjectClasses SET ShapeType = ?, HasM = ?, HasZ = ? WHERE Name = ?", CInt(shape.GeometryType), shape.HasM, shape.HasZ, name)
             Return New FeatureClass(Me, name)
         End Function
 
@@ -209,8 +215,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public ReadOnly Property Fields As IFields Implements IFeatureClass.Fields
             Get
                 Dim result As New FieldsClass
+                Dim info As Object() = Gdb.ClassInfo(Workspace.File, Table)
                 For Each row As Object() In Gdb.Rows(Workspace.File, "SELECT name, type FROM pragma_table_info(?) ORDER BY cid", Table)
-                    result.AddField(Field.FromColumn(CStr(row(0)), CStr(row(1))))
+                    Dim f As Field = Field.FromColumn(CStr(row(0)), CStr(row(1)))
+                    If f.Type = esriFieldType.esriFieldTypeGeometry Then f.GeometryDef = New GeometryDef With {.GeometryType = CType(CInt(info(1)), esriGeometryType), .HasM = CLng(info(2)) <> 0, .HasZ = CLng(info(3)) <> 0}
+                    result.AddField(f)
                 Next
                 Return result
             End Get
@@ -287,7 +296,12 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
+        ''' <summary>Drops the class; a shapefile's file goes with it.</summary>
         Public Sub Delete() Implements IDataset.Delete
+            If Gdb.Path(Workspace.File).EndsWith(".shp", StringComparison.OrdinalIgnoreCase) Then
+                IO.File.Delete(Gdb.Path(Workspace.File))
+                Return
+            End If
             Gdb.Run(Workspace.File, "DROP TABLE [" & Table & "]")
             Gdb.Run(Workspace.File, "DELETE FROM GDB_ObjectClasses WHERE Name = ?", Table)
         End Sub
@@ -586,8 +600,14 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             Return IO.File.Exists(Geodatabase.Gdb.Path(fileName))
         End Function
 
+        ''' <summary>Makes the empty geodatabase name.mdb in the folder.</summary>
         Public Function Create(ByVal parentDirectory As String, ByVal name As String, ByVal connectionProperties As IPropertySet, ByVal hWnd As Integer) As Geodatabase.IWorkspaceName Implements Geodatabase.IWorkspaceFactory.Create
-            Throw New NotImplementedException("ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory.Create stand-in")
+            Dim file As String = IO.Path.Combine(Geodatabase.Gdb.Path(parentDirectory), name & If(name.EndsWith(".mdb", StringComparison.OrdinalIgnoreCase), "", ".mdb"))
+            If IO.File.Exists(file) Then Throw New COMException("The geodatabase " & file & " already exists.")
+            IO.File.WriteAllBytes(file, New Byte() {})
+            Dim properties As New PropertySet
+            properties.SetProperty("DATABASE", file)
+            Return New Geodatabase.WorkspaceName With {.ConnectionProperties = properties, .WorkspaceFactoryProgID = "esriDataSourcesGDB.AccessWorkspaceFactory.1"}
         End Function
     End Class
 
@@ -595,9 +615,24 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Inherits AccessWorkspaceFactory
     End Class
 
+    ''' <summary>No SDE server is to be had: every connection answers that it does not exist.</summary>
     Public Class SdeWorkspaceFactory
-        Public Sub New()
-            Throw New NotImplementedException("ESRI.ArcGIS.DataSourcesGDB.SdeWorkspaceFactory stand-in")
-        End Sub
+        Implements Geodatabase.IWorkspaceFactory
+
+        Public Function Open(ByVal connectionProperties As IPropertySet, ByVal hWnd As Integer) As Geodatabase.IWorkspace Implements Geodatabase.IWorkspaceFactory.Open
+            Throw New COMException("The SDE server was not found.")
+        End Function
+
+        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As Geodatabase.IWorkspace Implements Geodatabase.IWorkspaceFactory.OpenFromFile
+            Throw New COMException("The SDE connection " & fileName & " was not found.")
+        End Function
+
+        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements Geodatabase.IWorkspaceFactory.IsWorkspace
+            Return False
+        End Function
+
+        Public Function Create(ByVal parentDirectory As String, ByVal name As String, ByVal connectionProperties As IPropertySet, ByVal hWnd As Integer) As Geodatabase.IWorkspaceName Implements Geodatabase.IWorkspaceFactory.Create
+            Throw New COMException("The SDE server was not found.")
+        End Function
     End Class
 End Namespace

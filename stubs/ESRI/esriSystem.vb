@@ -37,6 +37,28 @@ Namespace ESRI.ArcGIS.esriSystem
         End Function
     End Class
 
+    Public Class ArrayClass
+        Implements IArray
+
+        Public ReadOnly Items As New List(Of Object)
+
+        Public ReadOnly Property Count As Integer Implements IArray.Count
+            Get
+                Return Items.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Element(ByVal index As Integer) As Object Implements IArray.Element
+            Get
+                Return Items(index)
+            End Get
+        End Property
+
+        Public Sub RemoveAll() Implements IArray.RemoveAll
+            Items.Clear()
+        End Sub
+    End Class
+
     Public Class UID
         Public Property Value As Object
     End Class
