@@ -20,13 +20,12 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
 
 End Namespace
 
-Namespace ESRI.ArcGIS.DataSourcesFile
-    ''' <summary>
-    ''' Folders of shapefiles: the shapefile N is the file N.shp in the folder, itself a personal
-    ''' geodatabase file holding the one feature class N.
-    ''' </summary>
-    Public Class ShapefileWorkspaceFactory
+Namespace ESRI.ArcGIS.Geodatabase
+    ''' <summary>A factory of workspaces that are folders: the DATABASE property or the path names one.</summary>
+    Public MustInherit Class FolderWorkspaceFactory
         Implements IWorkspaceFactory
+
+        Protected MustOverride Function OpenFolder(ByVal folder As String) As IWorkspace
 
         Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
             Return IO.Directory.Exists(Gdb.Path(fileName))
@@ -34,7 +33,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
 
         Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
             If Not IsWorkspace(fileName) Then Throw New COMException("The folder " & fileName & " was not found.")
-            Return New ShapefileWorkspace(fileName)
+            Return OpenFolder(fileName)
         End Function
 
         Public Function Open(ByVal connectionProperties As esriSystem.IPropertySet, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
@@ -42,7 +41,21 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         End Function
 
         Public Function Create(ByVal parentDirectory As String, ByVal name As String, ByVal connectionProperties As esriSystem.IPropertySet, ByVal hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
-            Throw New NotImplementedException("ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory.Create stand-in")
+            Throw New COMException("A workspace of this kind is a folder: make the folder.")
+        End Function
+    End Class
+End Namespace
+
+Namespace ESRI.ArcGIS.DataSourcesFile
+    ''' <summary>
+    ''' Folders of shapefiles: the shapefile N is the file N.shp in the folder, itself a personal
+    ''' geodatabase file holding the one feature class N.
+    ''' </summary>
+    Public Class ShapefileWorkspaceFactory
+        Inherits FolderWorkspaceFactory
+
+        Protected Overrides Function OpenFolder(ByVal folder As String) As IWorkspace
+            Return New ShapefileWorkspace(folder)
         End Function
     End Class
 
@@ -123,23 +136,11 @@ Namespace ESRI.ArcGIS.DataSourcesFile
 
     ''' <summary>Folders of TINs. No job of this code makes a TIN, so none is ever found.</summary>
     Public Class TinWorkspaceFactory
-        Implements IWorkspaceFactory, IWorkspace, ITinWorkspace
+        Inherits FolderWorkspaceFactory
+        Implements IWorkspace, ITinWorkspace
 
-        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return IO.Directory.Exists(Gdb.Path(fileName))
-        End Function
-
-        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            If Not IsWorkspace(fileName) Then Throw New COMException("The folder " & fileName & " was not found.")
+        Protected Overrides Function OpenFolder(ByVal folder As String) As IWorkspace
             Return Me
-        End Function
-
-        Public Function Open(ByVal connectionProperties As esriSystem.IPropertySet, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
-            Return OpenFromFile(CStr(CType(connectionProperties, esriSystem.PropertySet).GetProperty("DATABASE")), hWnd)
-        End Function
-
-        Public Function Create(ByVal parentDirectory As String, ByVal name As String, ByVal connectionProperties As esriSystem.IPropertySet, ByVal hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
-            Throw New COMException("TINs are not made here.")
         End Function
 
         Public Function IsTin(ByVal name As String) As Boolean Implements ITinWorkspace.IsTin

@@ -272,23 +272,10 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
     End Class
 
     Public Class RasterWorkspaceFactory
-        Implements IWorkspaceFactory
+        Inherits FolderWorkspaceFactory
 
-        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return IO.Directory.Exists(fileName.Replace("\"c, IO.Path.DirectorySeparatorChar))
-        End Function
-
-        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            If Not IsWorkspace(fileName) Then Throw New COMException("The folder " & fileName & " was not found.")
-            Return New RasterWorkspace(fileName)
-        End Function
-
-        Public Function Open(ByVal connectionProperties As esriSystem.IPropertySet, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
-            Return OpenFromFile(CStr(CType(connectionProperties, esriSystem.PropertySet).GetProperty("DATABASE")), hWnd)
-        End Function
-
-        Public Function Create(ByVal parentDirectory As String, ByVal name As String, ByVal connectionProperties As esriSystem.IPropertySet, ByVal hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
-            Throw New NotImplementedException("ESRI.ArcGIS.DataSourcesRaster.RasterWorkspaceFactory.Create stand-in")
+        Protected Overrides Function OpenFolder(ByVal folder As String) As IWorkspace
+            Return New RasterWorkspace(folder)
         End Function
     End Class
 End Namespace
