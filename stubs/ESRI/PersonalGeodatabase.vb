@@ -495,37 +495,19 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Class Field
         Implements IField, IFieldEdit, IClone
 
-        Public Property Name As String Implements IFieldEdit.Name
+        Public Property Name As String Implements IFieldEdit.Name, IField.Name
         Public Property AliasName As String Implements IFieldEdit.AliasName
-        Public Property Type As esriFieldType Implements IFieldEdit.Type
-        Public Property GeometryDef As IGeometryDef Implements IFieldEdit.GeometryDef
+        Public Property Type As esriFieldType Implements IFieldEdit.Type, IField.Type
+        Public Property GeometryDef As IGeometryDef Implements IFieldEdit.GeometryDef, IField.GeometryDef
         Public Property Editable As Boolean = True Implements IFieldEdit.Editable
         Public Property IsNullable As Boolean = True Implements IFieldEdit.IsNullable
         Public Property Length As Integer Implements IFieldEdit.Length
         Public Property Precision As Integer Implements IFieldEdit.Precision
         Public Property Scale As Integer Implements IFieldEdit.Scale
 
-        Private ReadOnly Property ReadName As String Implements IField.Name
-            Get
-                Return Name
-            End Get
-        End Property
-
         Private ReadOnly Property ReadAliasName As String Implements IField.AliasName
             Get
                 Return If(AliasName, Name)
-            End Get
-        End Property
-
-        Private ReadOnly Property ReadType As esriFieldType Implements IField.Type
-            Get
-                Return Type
-            End Get
-        End Property
-
-        Private ReadOnly Property ReadGeometryDef As IGeometryDef Implements IField.GeometryDef
-            Get
-                Return GeometryDef
             End Get
         End Property
 
@@ -565,21 +547,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         Implements IGeometryDef, IGeometryDefEdit
 
         Public Property GeometryType As esriGeometryType Implements IGeometryDefEdit.GeometryType
-        Public Property HasM As Boolean Implements IGeometryDefEdit.HasM
-        Public Property HasZ As Boolean Implements IGeometryDefEdit.HasZ
+        Public Property HasM As Boolean Implements IGeometryDefEdit.HasM, IGeometryDef.HasM
+        Public Property HasZ As Boolean Implements IGeometryDefEdit.HasZ, IGeometryDef.HasZ
         Public Property SpatialReference As ISpatialReference Implements IGeometryDefEdit.SpatialReference
-
-        Private ReadOnly Property ReadHasM As Boolean Implements IGeometryDef.HasM
-            Get
-                Return HasM
-            End Get
-        End Property
-
-        Private ReadOnly Property ReadHasZ As Boolean Implements IGeometryDef.HasZ
-            Get
-                Return HasZ
-            End Get
-        End Property
     End Class
 End Namespace
 
