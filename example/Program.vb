@@ -107,16 +107,16 @@ Public Module Program
             {"OutPath", folder & Path.DirectorySeparatorChar}, {"TextBoxBuffersDatabase", "buffers.mdb"},
             {"ComboBoxBFields", "IrrigatedFields"}, {"ComboBoxPumpWells", "PumpingWells"}, {"ComboBoxCanals", "Modsim_Canals"},
             {"TextBoxRasterPrestring", "Prec"}, {"TextBoxPrecipitationDatabase", "precipitation.mdb"}}
-        For Each control As Control In Controls(settings)
+        For Each control As Control In AllControls(settings)
             If values.ContainsKey(control.Name) Then control.Text = values(control.Name)
         Next
         Return settings
     End Function
 
-    Private Iterator Function Controls(ByVal parent As Control) As IEnumerable(Of Control)
+    Public Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
         For Each child As Control In parent.Controls
             Yield child
-            For Each grandChild As Control In Controls(child)
+            For Each grandChild As Control In AllControls(child)
                 Yield grandChild
             Next
         Next

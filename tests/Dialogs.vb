@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports Melvorix.GEODSS.ANNGeoInputs.Example
 
 ''' <summary>
 ''' Answers the modal dialogs (message boxes, forms shown with ShowDialog) that code under test
@@ -24,7 +25,7 @@ Public Module Dialogs
                         If handler IsNot Nothing AndAlso handler(f) Then Continue For
                         Dim field As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         seen.Add(If(field Is Nothing, f.Text, CStr(field.GetValue(f))))
-                        Dim button As Button = AllControls(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = answer)
+                        Dim button As Button = Program.AllControls(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = answer)
                         If button IsNot Nothing Then button.PerformClick() Else f.Close()
                     Next
                 Finally
@@ -43,7 +44,7 @@ Public Module Dialogs
 
     ''' <summary>Picks a folder in a folder dialog, through its tree, and clicks OK.</summary>
     Public Function ChooseFolder(ByVal dialog As Form, ByVal folder As String) As Boolean
-        Dim tree As TreeView = AllControls(dialog).OfType(Of TreeView)().FirstOrDefault()
+        Dim tree As TreeView = Program.AllControls(dialog).OfType(Of TreeView)().FirstOrDefault()
         If tree Is Nothing Then Return False
         Dim node As TreeNode = tree.Nodes(0)
         For Each name As String In {"My Computer", "HDD"}.Concat(folder.Split({"/"c}, StringSplitOptions.RemoveEmptyEntries))
@@ -51,25 +52,16 @@ Public Module Dialogs
             node = node.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name OrElse n.Text.StartsWith(name & " ("))
         Next
         tree.SelectedNode = node
-        AllControls(dialog).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+        Program.AllControls(dialog).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
         Return True
     End Function
 
     ''' <summary>Types a file's path into a file dialog and clicks Open.</summary>
     Public Function ChooseFile(ByVal dialog As Form, ByVal file As String) As Boolean
-        Dim open As Button = AllControls(dialog).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Open")
+        Dim open As Button = Program.AllControls(dialog).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Open")
         If open Is Nothing Then Return False
-        AllControls(dialog).OfType(Of ComboBox)().First(Function(c) c.Text = "").Text = file
+        Program.AllControls(dialog).OfType(Of ComboBox)().First(Function(c) c.Text = "").Text = file
         open.PerformClick()
         Return True
-    End Function
-
-    Public Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
-        For Each c As Control In parent.Controls
-            Yield c
-            For Each child As Control In AllControls(c)
-                Yield child
-            Next
-        Next
     End Function
 End Module

@@ -27,7 +27,7 @@ Public Class GisTests
     End Sub
 
     Private Function PreReq(Of T As Control)(ByVal name As String) As T
-        Return Dialogs.AllControls(preReqs).OfType(Of T)().Single(Function(c) c.Name = name)
+        Return Program.AllControls(preReqs).OfType(Of T)().Single(Function(c) c.Name = name)
     End Function
 
     Private Function Column(ByVal file As String, ByVal table As String, ByVal name As String) As Object()
@@ -168,7 +168,7 @@ Public Class GisTests
         Assert.Equal({"2_1", "2_2", "3_1"}, pieces.Select(Function(r) r("BufferID")))
         Assert.Equal({500.0, 500.0, 800.0}, pieces.Select(Function(r) Math.Round(CDbl(r("Shape_Length")), 6)))
 
-        Dialogs.AllControls(settings).OfType(Of ComboBox)().Single(Function(c) c.Name = "ComboBoxBFields").Text = ""
+        Program.AllControls(settings).OfType(Of ComboBox)().Single(Function(c) c.Name = "ComboBoxBFields").Text = ""
         Dim result As Boolean = True
         Assert.Equal({"Irrigated fileds layer not specified"}, Dialogs.Answering(Sub() result = processing.RecalculateIrrigatedFields(buffers, app, settings, "BFieldsAll")))
         Assert.False(result)
@@ -218,8 +218,8 @@ Public Class GisTests
     Public Sub D1_DataManagementSettingsReachTheAnnInputs()
         Dim folder As String = TestFiles.NewFolder()
         settings.Show()
-        Dialogs.Answering(Sub() Dialogs.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "ButtonBrowseWorkingDir").PerformClick(), handler:=Function(f) Dialogs.ChooseFolder(f, dir))
-        Dialogs.Answering(Sub() Dialogs.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "Button3").PerformClick(), handler:=Function(f) Dialogs.ChooseFile(f, Path.Combine(dir, "buffers.mdb")))
+        Dialogs.Answering(Sub() Program.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "ButtonBrowseWorkingDir").PerformClick(), handler:=Function(f) Dialogs.ChooseFolder(f, dir))
+        Dialogs.Answering(Sub() Program.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "Button3").PerformClick(), handler:=Function(f) Dialogs.ChooseFile(f, Path.Combine(dir, "buffers.mdb")))
         Assert.Equal(Path.Combine(dir, "buffers.mdb"), settings.BuffersDatabase)
         Assert.Equal(project, settings.GetDBNameForLayer("IrrigatedFields"))
         Assert.Equal("PumpingWells", settings.GetDBTableNameForLayer("PumpingWells"))
@@ -231,7 +231,7 @@ Public Class GisTests
         processing.InitializeCheck()
         Assert.Equal("  Using: " & Path.Combine(dir, "buffers.mdb") & vbCrLf & "  Using : " & project & vbCrLf & "  Using : " & project & vbCrLf & "  Using : " & Path.Combine(dir, "precipitation.mdb") & vbCrLf, report.Single())
 
-        Dialogs.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Text = "Done").PerformClick()
+        Program.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Text = "Done").PerformClick()
         Assert.False(settings.Visible)
     End Sub
 End Class

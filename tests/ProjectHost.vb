@@ -48,7 +48,7 @@ Public MustInherit Class ProjectHost
     End Sub
 
     Protected Function Find(Of T As Control)(ByVal name As String) As T
-        Return Dialogs.AllControls(manager).OfType(Of T)().Single(Function(c) c.Name = name)
+        Return Program.AllControls(manager).OfType(Of T)().Single(Function(c) c.Name = name)
     End Function
 
     ''' <summary>Brings the button's tab to the front, as a user must, and clicks it.</summary>
@@ -75,8 +75,8 @@ Public MustInherit Class ProjectHost
         Return Dialogs.Answering(Sub() Click("ButtonnewScenario"), handler:=
             Function(f)
                 If Not TypeOf f Is NewScenario Then Return False
-                Dialogs.AllControls(f).OfType(Of TextBox)().Single().Text = name
-                Dialogs.AllControls(f).OfType(Of Button)().First(Function(b) b.Text = If(cancel, "Cancel", "Create")).PerformClick()
+                Program.AllControls(f).OfType(Of TextBox)().Single().Text = name
+                Program.AllControls(f).OfType(Of Button)().First(Function(b) b.Text = If(cancel, "Cancel", "Create")).PerformClick()
                 Return True
             End Function)
     End Function
