@@ -123,9 +123,9 @@ Public Class ANNSimulDataset
                     tblName = tblName & "_TRIB"
                 End If
 
-                ' Only the first file creates its target table with SELECT INTO. Later files
-                ' append, so their target table must already exist.
-                If i = 0 Then
+                ' The first file of each target table creates it with SELECT INTO. Later files
+                ' append to it.
+                If Not myDataBase.TableExist(tblName) Then
                     query2 = " SELECT Temp_GEODSSANNDataSet.* INTO " & tblName
                     query2 = query2 & " FROM Temp_GEODSSANNDataSet;"
                 Else
@@ -143,6 +143,7 @@ Public Class ANNSimulDataset
             Catch ex As Exception
                 RaiseEvent message("FAILED TO LOAD CSV FILES  - OUTPUT NOT LOADED !!!!")
                 RaiseEvent message(ex.ToString())
+                myDataBase.ExecuteQuery(" DROP TABLE Temp_GEODSSANNDataSet", True)
             End Try
 
             ' This steps once per file, even a failed one, to match the IniProgress count.

@@ -24,38 +24,30 @@ Public Class AnnDataTests
     <Fact>
     Public Sub S9_BuildsTheSimulationDatasetFromCsvFiles()
         Dim folder As String = AnnFolder()
+        ' A stray file without "Surf_GW" is reported and skipped, whichever place the folder lists it in.
+        File.WriteAllLines(Path.Combine(folder, "notes.csv"), {"A,B", "1,2"})
         File.WriteAllLines(Path.Combine(folder, "Surf_GWAbc.csv"), {"DataDate,Q1,Q2", "01/31/2010,1.5,2", "02/28/2010,3,"})
         File.WriteAllLines(Path.Combine(folder, "Surf_GWDef.csv"), {"DataDate,Q1,Q2", "03/31/2010,4.25,1"})
+        File.WriteAllLines(Path.Combine(folder, "Surf_GWTRAbc.csv"), {"DataDate,Q1,Q2", "04/30/2010,6,7"})
         Dim dataset As New ANNSimulDataset(dir, "n1", "basin.xy", Training())
         Dim messages As New List(Of String)
         AddHandler dataset.message, Sub(m) messages.Add(m)
-        dataset.CreateDataset()
+        Assert.Empty(Dialogs.Answering(Sub() dataset.CreateDataset()))
 
-        Assert.Equal(dir & "\GeoDSSANN_basin\n1\n1.mdb", messages.Single().Replace("    Processing: ", ""))
+        Assert.Equal(dir & "\GeoDSSANN_basin\n1\n1.mdb", messages(0).Replace("    Processing: ", ""))
+        Assert.Single(messages, "FAILED TO LOAD CSV FILES  - OUTPUT NOT LOADED !!!!")
         Dim db As New MyDBUtils(Path.Combine(folder, "n1.mdb"))
         Dim rows As DataTable = db.GetTableFromDB("SELECT * FROM GEODSSANNDataSet ORDER BY DataDate", "D")
         Assert.Equal({"DataDate", "Q1", "Q2", "DataID"}, rows.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal(GetType(DateTime), rows.Columns("DataDate").DataType)
+        Assert.Equal(3, rows.Rows.Count)
         Assert.Equal({#1/31/2010#, 1.5, 2, 7}, rows.Rows(0).ItemArray)
         Assert.True(IsDBNull(rows.Rows(1)("Q2")))
         Assert.Equal(8, rows.Rows(2)("DataID"))
         Assert.Equal(4.25, rows.Rows(2)("Q1"))
+        Assert.Equal({#4/30/2010#, 6, 7, 7}, db.GetTableFromDB("SELECT * FROM GEODSSANNDataSet_TRIB", "T").Rows.Cast(Of DataRow)().Single().ItemArray)
         Assert.False(db.TableExist("Temp_GEODSSANNDataSet"))
         Assert.Equal(5.5, db.GetSingleRowValueFromDB("SELECT * FROM ANN_Test_Table", "Q1"))
-    End Sub
-
-    <Fact>
-    Public Sub S9_ReportsAndSkipsCsvWithoutSurfGwName()
-        File.WriteAllLines(Path.Combine(AnnFolder(), "notes.csv"), {"A,B", "1,2"})
-        Dim dataset As New ANNSimulDataset(dir, "n1", "basin", Training())
-        Dim messages As New List(Of String)
-        AddHandler dataset.message, Sub(m) messages.Add(m)
-        dataset.CreateDataset()
-
-        Assert.Equal("FAILED TO LOAD CSV FILES  - OUTPUT NOT LOADED !!!!", messages(1))
-        Dim db As New MyDBUtils(Path.Combine(dir, "GeoDSSANN_basin", "n1", "n1.mdb"))
-        Assert.False(db.TableExist("GEODSSANNDataSet"))
-        Assert.True(db.TableExist("ANN_Test_Table"))
     End Sub
 
     <Fact>
