@@ -1810,14 +1810,14 @@ ShellError:
                     TempSum = BR.ReadInt32
                     For m = 1 To TempSum
                         temp = BR.ReadInt32
-                        ' Below Nrow*Ncol the split gives back the same flat index: with 20
+                        ' Up to Nrow*Ncol the split gives back the same flat index: with 20
                         ' columns, 45 gives col 5 and row 3, and (3-1)*20+5 is 45 again. Only cell
                         ' numbers in the first two layers are placed.
-                        If temp < Me.Nrow * Me.Ncol Then
+                        If temp <= Me.Nrow * Me.Ncol Then
                             layer = 1
                             col = temp Mod Me.Ncol
                             row = (temp - col) / Me.Ncol + 1
-                        ElseIf temp > Me.Nrow * Me.Ncol And temp < Me.Nrow * Me.Ncol * 2 Then
+                        ElseIf temp > Me.Nrow * Me.Ncol And temp <= Me.Nrow * Me.Ncol * 2 Then
                             layer = 2
                             temp = temp - Me.Nrow * Me.Ncol
                             col = temp Mod Me.Ncol
@@ -1841,7 +1841,7 @@ ShellError:
                     TempSum = BR.ReadInt32
                     For m = 1 To TempSum
                         temp = BR.ReadInt32
-                        If temp < Me.Nrow * Me.Ncol Then
+                        If temp <= Me.Nrow * Me.Ncol Then
                             layer = 1
                             col = temp Mod Me.Ncol
                             row = (temp - col) / Me.Ncol + 1
@@ -1866,7 +1866,7 @@ ShellError:
                     TempSum = BR.ReadInt32
                     For m = 1 To TempSum
                         temp = BR.ReadInt32
-                        If temp < Me.Nrow * Me.Ncol Then
+                        If temp <= Me.Nrow * Me.Ncol Then
                             layer = 1
                             col = temp Mod Me.Ncol
                             row = (temp - col) / Me.Ncol + 1
@@ -1890,7 +1890,7 @@ ShellError:
                     TempSum = BR.ReadInt32
                     For m = 1 To TempSum
                         temp = BR.ReadInt32
-                        If temp < Me.Nrow * Me.Ncol Then
+                        If temp <= Me.Nrow * Me.Ncol Then
                             layer = 1
                             col = temp Mod Me.Ncol
                             row = (temp - col) / Me.Ncol + 1
@@ -1928,7 +1928,7 @@ ShellError:
                     TempSum = BR.ReadInt32
                     For m = 1 To TempSum
                         temp = BR.ReadInt32
-                        If temp < Me.Nrow * Me.Ncol Then
+                        If temp <= Me.Nrow * Me.Ncol Then
                             layer = 1
                             col = temp Mod Me.Ncol
                             row = (temp - col) / Me.Ncol + 1

@@ -100,11 +100,11 @@ Public Class ModflowTests
                 header("FLOW RIGHT FACE ")
                 For i As Integer = 1 To n * NLAY : w.Write(99.0F) : Next
                 header("WELLS")
-                ' One value a cell, no names; cell 4 twice is summed.
+                ' One value a cell, no names; cell 4 twice is summed. The last cell of a layer is its own.
                 w.Write(1) : w.Write(3)
-                w.Write(4) : w.Write(-1.5F) : w.Write(4) : w.Write(-2.0F) : w.Write(n + 2) : w.Write(-7.0F * sp)
+                w.Write(4) : w.Write(-1.5F) : w.Write(4) : w.Write(-2.0F) : w.Write(2 * n) : w.Write(-7.0F * sp)
                 header("RIVER LEAKAGE")
-                w.Write(1) : w.Write(1) : w.Write(n + 5) : w.Write(3.0F * sp)
+                w.Write(1) : w.Write(2) : w.Write(n + 5) : w.Write(3.0F * sp) : w.Write(n) : w.Write(-5.0F)
                 header("RECHARGE")
                 For i As Integer = 1 To n : w.Write(If(i = 5, 2, 1)) : Next
                 For i As Integer = 1 To n : w.Write(0.5F * i) : Next
@@ -114,14 +114,15 @@ Public Class ModflowTests
         Dim messages As New List(Of String)
         AddHandler m.MessageOut, Sub(msg) messages.Add(msg)
         m.AssignFileName(Path.Combine(dir, "run.CCF"), True)
-        m.MODFLOWReadFlowData6(2)
+        Assert.Empty(Dialogs.Answering(Sub() m.MODFLOWReadFlowData6(2)))
 
         Assert.Equal(2, m.NumTS)
         Assert.Contains("Last Stress Period = 2", messages.Single())
         Assert.Equal(-3.5F, CSng(m.WellsFluxValue(1, 4)))
-        Assert.Equal(-14.0F, CSng(m.WellsFluxValue(2, 2, 2)))
+        Assert.Equal(-14.0F, CSng(m.WellsFluxValue(2, n, 2)))
         Assert.Equal(6.0F, CSng(m.RiverFluxValue(2, 5)))
         Assert.Equal(0.0F, CSng(m.RiverFluxValue(2, 5, 1)))
+        Assert.Equal(-5.0F, CSng(m.RiverFluxValue(2, n, 1)))
         ' The recharge of cell 5 lands in layer 2, the others in layer 1.
         Assert.Equal(2.5F, CSng(m.RechFluxValue(1, 5, 2)))
         Assert.Equal(1.5F, CSng(m.RechFluxValue(1, 3, 1)))
