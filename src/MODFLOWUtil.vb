@@ -983,8 +983,6 @@ Public Class MODFLOWUtil
         Dim j As Integer
         Dim temp As Double
         Dim tempSng As Single
-        Dim progressDisplay As Object
-        Dim INEVTR As Object
         Dim FileStr As System.IO.FileStream
         Dim BR As IO.BinaryReader
         Dim FNum As Integer, tmpBuff() As Single, IRCALC As Integer, IRCALC2 As Integer, TypeArr() As Integer
@@ -1029,7 +1027,7 @@ Public Class MODFLOWUtil
                 End If
             End If
 
-            If INEVTR < 0 Then
+            If inIrcalc < 0 Then
                 ETValues.Add(tmpcoll)
             Else
                 outstr = LineInput(FNum)

@@ -37,8 +37,8 @@ Public Class ModflowTests
         End Using
     End Sub
 
-    Private Function ReadOldFormat() As MODFLOWUtil
-        WriteCcf40(2)
+    Private Function ReadOldFormat(Optional ByVal steps As Integer = 2) As MODFLOWUtil
+        WriteCcf40(steps)
         Dim m As New MODFLOWUtil
         m.AssignFileName(Path.Combine(dir, "model40.CCF"), False)
         m.MODFLOWGeneralInfo()
@@ -217,12 +217,12 @@ Public Class ModflowTests
 
     <Fact>
     Public Sub M4_ReadsEvapotranspirationStepByStep()
-        Dim m As MODFLOWUtil = ReadOldFormat()
-        ' Step 1: surface, rate and depth arrays; step 2: a constant rate only.
-        File.WriteAllLines(Path.Combine(dir, "model.ET"), {" 1 0", " 1 0 1 0", "INTERNAL", "1 1 1", "1 1 1", "INTERNAL", "0.1 0.1 0.1", "0.2 0.2 0.2", "INTERNAL", "3 3 3", "3 3 3", "-1 0 -1 0", "CONSTANT     0.001"})
+        Dim m As MODFLOWUtil = ReadOldFormat(3)
+        ' Step 1: surface, rate and depth arrays; step 2: a constant rate only; step 3 reuses the rate.
+        File.WriteAllLines(Path.Combine(dir, "model.ET"), {" 1 0", " 1 0 1 0", "INTERNAL", "1 1 1", "1 1 1", "INTERNAL", "0.1 0.1 0.1", "0.2 0.2 0.2", "INTERNAL", "3 3 3", "3 3 3", "-1 0 -1 0", "CONSTANT     0.001", "-1 -1 -1 0"})
         Dim steps As Integer = 0
         AddHandler m.StepProgressBar, Sub() steps += 1
         m.MODFLOWETRead()
-        Assert.Equal(2, steps)
+        Assert.Equal(3, steps)
     End Sub
 End Class
