@@ -175,11 +175,13 @@ Public Class ANNProcessingPreReqs
     Private Sub ButtonAssignPumping_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAssignPumping.Click
 
         If Not m_ANNInputsProcessing Is Nothing Then
-            ' Buffers are assigned to both well tables before the area IDs are generated. The
+            ' Buffers are assigned to both well tables, and BufferID takes the All one (the set
+            ' that initialization makes active), before the area IDs are generated. The
             ' checkbox is set only when initialization succeeded.
             If Me.m_ANNInputsProcessing.initializeFAILED = False Then
                 m_ANNInputsProcessing.assignBuffersToPumpingWells(ANNInputsProcessing.TableTypes.All, ProgressBarPreR)
                 m_ANNInputsProcessing.assignBuffersToPumpingWells(ANNInputsProcessing.TableTypes.ModelClipped, ProgressBarPreR)
+                m_ANNInputsProcessing.UpdatePumpingWellsBufferID(ANNInputsProcessing.TableTypes.All)
 
                 m_ANNInputsProcessing.GeneratePumpsAreaIDs()
                 CheckBoxPreR_Pumping.Checked = True

@@ -50,20 +50,17 @@ Public Class GisTests
 
     <Fact>
     Public Sub A2_A7_WellsGetBufferAndAreaIDs()
+        ' A new wells table: no buffer or area IDs yet.
+        Call New MyDBUtils(wells).ExecuteQuery("UPDATE PumpingWells SET BufferID = NULL, MOD_AreaID = NULL")
         OpenPreReqs()
         PreReq(Of Button)("ButtonAssignPumping").PerformClick()
 
         ' Well 3 lies outside every buffer.
         Assert.Equal({"2_1", "2_2", Nothing}, Column(wells, "PumpingWells", "BufferID_All"))
         Assert.Equal({"2_1", "2_2", Nothing}, Column(wells, "PumpingWells", "BufferID_ModelClipped"))
-        Assert.Equal({"2", "2", "5"}, Column(wells, "PumpingWells", "MOD_AreaID"))
-        Assert.True(PreReq(Of CheckBox)("CheckBoxPreR_Pumping").Checked)
-
-        Dim processing As New ANNInputsProcessing(settings)
-        processing.UpdatePumpingWellsBufferID(ANNInputsProcessing.TableTypes.All)
-        processing.GeneratePumpsAreaIDs()
         Assert.Equal({"2_1", "2_2", Nothing}, Column(wells, "PumpingWells", "BufferID"))
         Assert.Equal({"2", "2", "0"}, Column(wells, "PumpingWells", "MOD_AreaID"))
+        Assert.True(PreReq(Of CheckBox)("CheckBoxPreR_Pumping").Checked)
     End Sub
 
     <Fact>
