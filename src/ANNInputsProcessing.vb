@@ -320,7 +320,7 @@ Public Class ANNInputsProcessing
         sqlstr += " FROM(ClippedBuffers)"
         sqlstr += " GROUP BY ClippedBuffers.BufferID"
         sqlstr += " ) AS SumClippedAreas ON All_Buffers_FC.BufferID = SumClippedAreas.BufferID"
-        sqlstr += " WHERE (((All_Buffers_FC.BufferID) Like '" & gridID & "_%'));"
+        sqlstr += " WHERE ((Left(All_Buffers_FC.BufferID, " & Len(gridID & "_") & ")='" & gridID & "_'));"
 
         Dim dt As DataTable = m_DBBuffer.GetTableFromDB(sqlstr, "BuffComp", False)
         Try

@@ -108,7 +108,12 @@ Public Class GisTests
         Assert.Equal(2.0F, pumping(1))
         Assert.Equal({0.0F, 0.0F, 0.0F}, processing.CalcPumpingInputValues("9_9", pumped, 0.2F))
         Assert.Equal(0.22F, processing.BufferAreaCalculation("2_3"), 5)
+        ' Grid 23's clipped buffer is half of it; grid 2 is not changed by that.
+        Dim buffers As New MyDBUtils(Path.Combine(dir, "buffers.mdb"))
+        buffers.InsertValuesInDBTable(Table("All_Buffers_FC", "BufferID:String Shape_Area:Double", {"23_1", 1000000.0}))
+        buffers.InsertValuesInDBTable(Table("ClippedBuffers", "BufferID:String Shape_Area:Double", {"23_1", 500000.0}))
         Assert.True(processing.CheckDiffBuffAreas(3))
+        Assert.True(processing.CheckDiffBuffAreas(23))
         Assert.False(processing.CheckDiffBuffAreas(2))
 
         ' Flows of the non-demand links within grid 2 or crossing its edge: (10 + 30) / 2.
