@@ -61,6 +61,10 @@ Partial Class DataManagement
         Me.Label21 = New System.Windows.Forms.Label
         Me.ComboBoxZonalDataset = New System.Windows.Forms.ComboBox
         Me.ComboBoxRunoffCoef = New System.Windows.Forms.ComboBox
+        Me.Label10 = New System.Windows.Forms.Label
+        Me.Label11 = New System.Windows.Forms.Label
+        Me.TextBoxRasterPrestring = New System.Windows.Forms.TextBox
+        Me.TextBoxPrecipitationDatabase = New System.Windows.Forms.TextBox
         Me.TabPage1 = New System.Windows.Forms.TabPage
         Me.GroupBox15 = New System.Windows.Forms.GroupBox
         Me.ButtonCalcUpstreamLength = New System.Windows.Forms.Button
@@ -386,6 +390,10 @@ Partial Class DataManagement
         Me.TabPageNEXRAD.Controls.Add(Me.Label21)
         Me.TabPageNEXRAD.Controls.Add(Me.ComboBoxZonalDataset)
         Me.TabPageNEXRAD.Controls.Add(Me.ComboBoxRunoffCoef)
+        Me.TabPageNEXRAD.Controls.Add(Me.Label10)
+        Me.TabPageNEXRAD.Controls.Add(Me.Label11)
+        Me.TabPageNEXRAD.Controls.Add(Me.TextBoxRasterPrestring)
+        Me.TabPageNEXRAD.Controls.Add(Me.TextBoxPrecipitationDatabase)
         Me.TabPageNEXRAD.Location = New System.Drawing.Point(4, 21)
         Me.TabPageNEXRAD.Name = "TabPageNEXRAD"
         Me.TabPageNEXRAD.Size = New System.Drawing.Size(304, 303)
@@ -456,6 +464,38 @@ Partial Class DataManagement
         Me.ComboBoxRunoffCoef.Name = "ComboBoxRunoffCoef"
         Me.ComboBoxRunoffCoef.Size = New System.Drawing.Size(152, 20)
         Me.ComboBoxRunoffCoef.TabIndex = 51
+        '
+        'Label10
+        '
+        Me.Label10.AutoSize = True
+        Me.Label10.Location = New System.Drawing.Point(8, 122)
+        Me.Label10.Name = "Label10"
+        Me.Label10.Size = New System.Drawing.Size(84, 14)
+        Me.Label10.TabIndex = 56
+        Me.Label10.Text = "Raster Table Prefix"
+        '
+        'Label11
+        '
+        Me.Label11.AutoSize = True
+        Me.Label11.Location = New System.Drawing.Point(8, 146)
+        Me.Label11.Name = "Label11"
+        Me.Label11.Size = New System.Drawing.Size(101, 14)
+        Me.Label11.TabIndex = 57
+        Me.Label11.Text = "Precipitation Database"
+        '
+        'TextBoxRasterPrestring
+        '
+        Me.TextBoxRasterPrestring.Location = New System.Drawing.Point(152, 120)
+        Me.TextBoxRasterPrestring.Name = "TextBoxRasterPrestring"
+        Me.TextBoxRasterPrestring.Size = New System.Drawing.Size(144, 20)
+        Me.TextBoxRasterPrestring.TabIndex = 58
+        '
+        'TextBoxPrecipitationDatabase
+        '
+        Me.TextBoxPrecipitationDatabase.Location = New System.Drawing.Point(152, 144)
+        Me.TextBoxPrecipitationDatabase.Name = "TextBoxPrecipitationDatabase"
+        Me.TextBoxPrecipitationDatabase.Size = New System.Drawing.Size(144, 20)
+        Me.TextBoxPrecipitationDatabase.TabIndex = 59
         '
         'TabPage1
         '
@@ -637,6 +677,10 @@ Partial Class DataManagement
     Friend WithEvents Label21 As System.Windows.Forms.Label
     Friend WithEvents ComboBoxZonalDataset As System.Windows.Forms.ComboBox
     Friend WithEvents ComboBoxRunoffCoef As System.Windows.Forms.ComboBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents TextBoxRasterPrestring As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxPrecipitationDatabase As System.Windows.Forms.TextBox
     Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
     Friend WithEvents GroupBox15 As System.Windows.Forms.GroupBox
     Friend WithEvents ButtonCalcUpstreamLength As System.Windows.Forms.Button

@@ -14,8 +14,6 @@ Public Class DataManagement
 
     End Sub
 
-    Friend WithEvents TextBoxRasterPrestring As System.Windows.Forms.TextBox
-    Friend WithEvents TextBoxPrecipitationDatabase As System.Windows.Forms.TextBox
     Private m_app As ESRI.ArcGIS.Framework.IApplication
 
     ''' <summary>
@@ -24,14 +22,6 @@ Public Class DataManagement
     Public Sub New(ByVal m_app As ESRI.ArcGIS.Framework.IApplication)
         Me.New()
         Me.m_app = m_app
-
-        ' The precipitation rasters' table prefix and database, on the Precipitation tab.
-        TextBoxRasterPrestring = New System.Windows.Forms.TextBox With {.Name = "TextBoxRasterPrestring", .Location = New System.Drawing.Point(152, 120), .Size = New System.Drawing.Size(144, 20)}
-        TextBoxPrecipitationDatabase = New System.Windows.Forms.TextBox With {.Name = "TextBoxPrecipitationDatabase", .Location = New System.Drawing.Point(152, 144), .Size = New System.Drawing.Size(144, 20)}
-        TabPageNEXRAD.Controls.Add(New System.Windows.Forms.Label With {.Text = "Raster Table Prefix", .Location = New System.Drawing.Point(8, 122), .AutoSize = True})
-        TabPageNEXRAD.Controls.Add(New System.Windows.Forms.Label With {.Text = "Precipitation Database", .Location = New System.Drawing.Point(8, 146), .AutoSize = True})
-        TabPageNEXRAD.Controls.Add(TextBoxRasterPrestring)
-        TabPageNEXRAD.Controls.Add(TextBoxPrecipitationDatabase)
     End Sub
 
     ''' <summary>
