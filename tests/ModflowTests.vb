@@ -100,7 +100,7 @@ Public Class ModflowTests
                 header("FLOW RIGHT FACE ")
                 For i As Integer = 1 To n * NLAY : w.Write(99.0F) : Next
                 header("WELLS")
-                ' One value a cell, no names; cell 4 twice is summed. The last cell of a layer is its own.
+                ' One value a cell, no names; cell 4 twice is summed. Cells n and 2 * n end layers 1 and 2.
                 w.Write(1) : w.Write(3)
                 w.Write(4) : w.Write(-1.5F) : w.Write(4) : w.Write(-2.0F) : w.Write(2 * n) : w.Write(-7.0F * sp)
                 header("RIVER LEAKAGE")
