@@ -1050,6 +1050,7 @@ Public Class MODFLOWUtil
                         Next n
                     Next i
                     ETValues.Add(tempcoll)
+                    tmpcoll = tempcoll
                 Else
                     MsgBox("(INEVTR)There has been an error reading the ET file, Unexpected string ", MsgBoxStyle.Critical)
                 End If
