@@ -80,8 +80,8 @@ Public Class ANNInputsProcessing
     ''' <summary>
     ''' Loads the tables for both the full and the clipped buffer variants up front, so
     ''' setActiveBufferTables can switch between them without rereading. A missing required table
-    ''' sets initializeFAILED and adds to errorMSG. An exception is only shown in a message box, so
-    ''' callers check initializeFAILED and errorMSG.
+    ''' sets initializeFAILED and adds to errorMSG. An exception is shown in a message box and sets
+    ''' initializeFAILED, so callers check initializeFAILED and errorMSG.
     ''' </summary>
     Public Sub New(ByVal m_DataManagement As DataManagement, Optional ByVal dataPrep As Boolean = False, Optional ByVal tempBuffPath As String = "")
         Dim BuffFieldsDBName As String, BFieldsDBTableName As String, DBName As String, TableName As String
@@ -227,6 +227,7 @@ Public Class ANNInputsProcessing
             End If
 
         Catch exc As Exception
+            initializeFAILED = True
             MessageBox.Show(exc.ToString)
         End Try
     End Sub
@@ -1037,8 +1038,8 @@ Public Class ANNInputsProcessing
     End Function
     Public Function GetBCells(ByVal gridID As String) As DataRow()
         Dim BCells() As DataRow
-        ' This is a prefix match on the BufferID text.
-        BCells = m_BGridCells.Select("BufferID LIKE '" & gridID & "*'")
+        ' This is a prefix match on the grid number and the underscore that ends it in BufferID.
+        BCells = m_BGridCells.Select("BufferID LIKE '" & gridID & "_*'")
 
         Return BCells
     End Function

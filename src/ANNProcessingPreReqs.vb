@@ -93,7 +93,7 @@ Public Class ANNProcessingPreReqs
     End Sub
 
     Private Sub ButtonGridID_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAssignGridID.Click
-
+        Dim mywEdit As IWorkspaceEdit = Nothing
         Try
 
 
@@ -117,7 +117,7 @@ Public Class ANNProcessingPreReqs
 
             Dim bufferIDsWorkspace As IFeatureWorkspace = dbutilities.OpenAccessDatabase(m_scenarios.dBName)
             myWorkspace = CType(bufferIDsWorkspace, IWorkspace)
-            Dim mywEdit As IWorkspaceEdit = CType(myWorkspace, IWorkspaceEdit)
+            mywEdit = CType(myWorkspace, IWorkspaceEdit)
             ' All Store calls on the node layers happen inside this edit session, which is saved
             ' by StopEditing(True).
             mywEdit.StartEditing(False)
@@ -161,7 +161,9 @@ Public Class ANNProcessingPreReqs
             RaiseEvent preReqsChanged()
 
         Catch ex As Exception
-            ' On error the checkbox is not set and preReqsChanged is not raised.
+            ' On error the edit session is discarded, the checkbox is not set and preReqsChanged is
+            ' not raised.
+            If Not mywEdit Is Nothing AndAlso mywEdit.IsBeingEdited Then mywEdit.StopEditing(False)
             MessageBox.Show(ex.Message.ToString & vbCrLf & ex.StackTrace.ToString)
 
         End Try
@@ -266,8 +268,7 @@ Public Class ANNProcessingPreReqs
             End If
             m_pFeat = m_pCursor.NextFeature
         Loop
-
-        CheckBoxPreR_NodesIDAssigned.Checked = True
+        If System.Runtime.InteropServices.Marshal.IsComObject(m_pCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(m_pCursor)
     End Sub
 
 

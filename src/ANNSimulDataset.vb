@@ -35,10 +35,10 @@ Public Class ANNSimulDataset
 
     Private Function CreateAccessDatabase() As Boolean
         Try
-            ' Delete errors are ignored. If the file still exists, it is reused and ok stays
-            ' True.
+            ' An old database that cannot be deleted is not reused: its tables would collide.
             File.Delete(Me.DBFullPath)
         Catch ex As Exception
+            Return False
         End Try
 
         Dim ok As Boolean = True
@@ -65,7 +65,10 @@ Public Class ANNSimulDataset
     Public Sub CreateDataset()
         Dim csvList() As String = Directory.GetFiles(Me.DBPath, "*.csv")
 
-        Call CreateAccessDatabase()
+        If Not CreateAccessDatabase() Then
+            RaiseEvent message("FAILED TO CREATE " & Me.DBFullPath)
+            Exit Sub
+        End If
         Dim OutputSurfGW As Boolean = False
         Dim myDataBase As MyDBUtils
         myDataBase = New MyDBUtils(Me.DBFullPath, False)

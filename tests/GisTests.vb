@@ -78,6 +78,9 @@ Public Class GisTests
 
     <Fact>
     Public Sub A3_InitialisationReportNamesTheMissingTable()
+        ' A map layer that has lost its data source fails the initialisation too.
+        CType(GISUtilities.GetLayer(app, "IrrigatedFields", True), ESRI.ArcGIS.Carto.IFeatureLayer).FeatureClass = Nothing
+        Dialogs.Answering(Sub() Assert.True(New ANNInputsProcessing(settings).initializeFAILED))
         Call New MyDBUtils(Path.Combine(dir, "buffers.mdb")).DeleteExistingTables("ClippedBuffers")
         OpenPreReqs()
         Assert.True(preReqs.initializeFAILED)
@@ -88,6 +91,8 @@ Public Class GisTests
 
     <Fact>
     Public Sub A4_BufferInputsFromTheBuffersDatabase()
+        Dim buffers As New MyDBUtils(Path.Combine(dir, "buffers.mdb"))
+        buffers.InsertValuesInDBTable(Table("BGridCells", "BufferID:String Cell:Int32", {"23_1", 99}))
         Dim processing As New ANNInputsProcessing(settings)
         Dim report As New List(Of String)
         AddHandler processing.message, Sub(msg) report.Add(msg)
@@ -109,7 +114,6 @@ Public Class GisTests
         Assert.Equal({0.0F, 0.0F, 0.0F}, processing.CalcPumpingInputValues("9_9", pumped, 0.2F))
         Assert.Equal(0.22F, processing.BufferAreaCalculation("2_3"), 5)
         ' Grid 23's clipped buffer is half of it; grid 2 is not changed by that.
-        Dim buffers As New MyDBUtils(Path.Combine(dir, "buffers.mdb"))
         buffers.InsertValuesInDBTable(Table("All_Buffers_FC", "BufferID:String Shape_Area:Double", {"23_1", 1000000.0}))
         buffers.InsertValuesInDBTable(Table("ClippedBuffers", "BufferID:String Shape_Area:Double", {"23_1", 500000.0}))
         Assert.True(processing.CheckDiffBuffAreas(3))
@@ -135,7 +139,7 @@ Public Class GisTests
         Assert.Equal({2.5, 1.0, 1350.5F, 250.0F, 1400.0F, 1380.0F, 1360.0F, 0.25F},
                      {processing.GetStreamLength("2", ANNInputsProcessing.StreamType.MainRiver), processing.GetBufferArea("2_1"), processing.GetStreamElevation("2"), processing.GetBCanalLength("2", "2"),
                       processing.GetBufferElevation("2_3"), processing.GetBufferCanalsElevation("2_3"), processing.GetBufferWBodiesElevation("2_3"), processing.GetBufferWBodiesArea("2_3")}.Select(Function(v) CDbl(v)).Select(Function(v) Math.Round(v, 4)))
-        Assert.Equal(45, processing.GetBCells("2")(0)("Cell"))
+        Assert.Equal(45, Assert.Single(processing.GetBCells("2"))("Cell"))
         Assert.Equal(0.0F, processing.GetBufferElevation("9_9"))
         Assert.Contains("        Elevation not found BufferID = 9_9", report)
     End Sub

@@ -98,6 +98,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IWorkspaceEdit
         Sub StartEditing(ByVal withUndoRedo As Boolean)
         Sub StopEditing(ByVal saveEdits As Boolean)
+        Function IsBeingEdited() As Boolean
     End Interface
 
     Public Interface IWorkspaceFactory

@@ -153,12 +153,20 @@ Namespace ESRI.ArcGIS.Geodatabase
             Throw New COMException("The feature dataset " & name & " was not found.")
         End Function
 
+        Private editing As Boolean
+
         ''' <summary>Edits are written as they are made, so a session holds no lock on the file.</summary>
         Public Sub StartEditing(ByVal withUndoRedo As Boolean) Implements IWorkspaceEdit.StartEditing
+            editing = True
         End Sub
 
         Public Sub StopEditing(ByVal saveEdits As Boolean) Implements IWorkspaceEdit.StopEditing
+            editing = False
         End Sub
+
+        Public Function IsBeingEdited() As Boolean Implements IWorkspaceEdit.IsBeingEdited
+            Return editing
+        End Function
 
         Public ReadOnly Property Category As String Implements IDataset.Category
             Get
