@@ -75,7 +75,7 @@ Partial Public Class ArkScenariosManager
 
     Private Sub ButtonApplyCnst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonApplyCnst.Click
         Dim i As Integer
-        Dim whereExpression As String = "[ScenarioName] = '" & ComboBoxActScenario.Text & "'"
+        Dim whereExpression As String = "[ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'"
         Dim filteredRows() As DataRow
         If CheckBoxDrainScenario.Checked Or CheckBoxPumpScenario.Checked Then 'Drain or Pump practices
             filteredRows = scenariosBAreas.Select(whereExpression)
@@ -104,7 +104,7 @@ Partial Public Class ArkScenariosManager
 
     Public Function GetDrainageFactor(ByVal AreaID As Integer) As Single
         Dim filteredRows() As DataRow
-        filteredRows = scenariosBAreas.Select("[AreaID] = " & AreaID & " AND [ScenarioName] = '" & ComboBoxActScenario.Text & "'")
+        filteredRows = scenariosBAreas.Select("[AreaID] = " & AreaID & " AND [ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'")
         If filteredRows.Length > 0 Then
             ' Returns only the first matching row as a fraction, e.g. Drain_Int 15 gives 0.15. An
             ' area with no row for the scenario gives 0.
@@ -117,7 +117,7 @@ Partial Public Class ArkScenariosManager
 
     Public Function GetPumpingFactor(ByVal AreaID As Integer) As Single
         Dim filteredRows() As DataRow
-        filteredRows = scenariosBAreas.Select("[AreaID] = " & AreaID & " AND [ScenarioName] = '" & ComboBoxActScenario.Text & "'")
+        filteredRows = scenariosBAreas.Select("[AreaID] = " & AreaID & " AND [ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'")
         If filteredRows.Length > 0 Then
             ' Fraction as in GetDrainageFactor, e.g. Pump_Incr 20 gives 0.2. Areas with no row
             ' give 0.
@@ -448,19 +448,19 @@ Partial Public Class ArkScenariosManager
 
         ' A practice counts as active only when its column sums above zero over the scenario's
         ' rows. All zeros or a negative total leave it off.
-        If scenariosCanals.Compute("sum(Rech_Red)", "[ScenarioName] = '" & ComboBoxActScenario.Text & "'") > 0 Then
+        If scenariosCanals.Compute("sum(Rech_Red)", "[ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'") > 0 Then
             active_Rech = True
         Else
             active_Rech = False
             RadioButtonRech_ANN.Checked = False
         End If
-        If scenariosCanals.Compute("sum(Seep_Red)", "[ScenarioName] = '" & ComboBoxActScenario.Text & "'") > 0 Then
+        If scenariosCanals.Compute("sum(Seep_Red)", "[ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'") > 0 Then
             active_Seep = True
         Else
             active_Seep = False
             RadioButtonSeep_ANN.Checked = False
         End If
-        If scenariosBAreas.Compute("sum(Pump_Incr)", "[ScenarioName] = '" & ComboBoxActScenario.Text & "'") > 0 Then
+        If scenariosBAreas.Compute("sum(Pump_Incr)", "[ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'") > 0 Then
             active_Pump = True
         Else
             active_Pump = False
@@ -470,7 +470,7 @@ Partial Public Class ArkScenariosManager
 
         End If
 
-        If scenariosBAreas.Compute("sum(Drain_Int)", "[ScenarioName] = '" & ComboBoxActScenario.Text & "'") > 0 Then
+        If scenariosBAreas.Compute("sum(Drain_Int)", "[ScenarioName] = '" & Replace(ComboBoxActScenario.Text, "'", "''") & "'") > 0 Then
             active_Drain = True
         Else
             active_Drain = False

@@ -175,7 +175,7 @@ Partial Public Class ArkScenariosManager
     Private Function FindClosestTimeStep(ByVal m_CurrentDate As DateTime) As Integer
         Dim rowtime As DataRow()
         Dim m_TS As Integer
-        rowtime = m_BaseTSTable.Select("TSDate >=#" & m_CurrentDate & "#", "TSDate ASC")
+        rowtime = m_BaseTSTable.Select("TSDate >=#" & m_CurrentDate.ToString("MM/dd/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "#", "TSDate ASC")
         'trap for error
         If rowtime.Length > 0 Then
             m_TS = rowtime(0)("TSIndex")

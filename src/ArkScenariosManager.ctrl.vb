@@ -324,7 +324,7 @@ Partial Public Class ArkScenariosManager
     Private Function ReadANN_CONST(ByVal fileName As String, Optional ByVal asText As Boolean = False) As DataTable
         Dim dt As New DataTable
         If System.IO.File.Exists(fileName) Then
-            Dim sr As New System.IO.StreamReader(fileName)
+            Using sr As New System.IO.StreamReader(fileName)
             Dim words As String()
 
             Dim s As String = sr.ReadLine
@@ -357,7 +357,7 @@ Partial Public Class ArkScenariosManager
                 dt.Rows.Add(row)
                 s = sr.ReadLine
             Loop
-            sr.Close()
+            End Using
             Return dt
         Else
             Throw New Exception("File: " & fileName & " Not found.  Aborting execution.")

@@ -328,6 +328,7 @@ Partial Public Class ArkScenariosManager
 
     Private Sub AddGridStyleCanals()
 
+        If Not m_gridSt2 Is Nothing Then DataGridCanals.TableStyles.Remove(m_gridSt2)
         m_gridSt2 = New DataGridTableStyle
         With m_gridSt2
             .MappingName = "GEODSS_Ark_Scenarios_Canals"
@@ -376,6 +377,7 @@ Partial Public Class ArkScenariosManager
 
     Private Sub AddGridStyleBAreas()
 
+        If Not m_gridSt3 Is Nothing Then DataGridAreas.TableStyles.Remove(m_gridSt3)
         m_gridSt3 = New DataGridTableStyle
         With m_gridSt3
             .MappingName = "GEODSS_Ark_Scenarios_BAreas"
@@ -413,8 +415,8 @@ Partial Public Class ArkScenariosManager
 
 
         LoadTableData(scenariosTable, DataGridScnPrefs, scenariosView)
-        ' When no row matches, m_ActScenario keeps the row from an earlier selection, so the text
-        ' boxes show that row's values.
+        ' When no row matches, m_ActScenario keeps the row from an earlier selection (none after a
+        ' delete), so the text boxes show that row's values.
         If Not m_ActScenario Is Nothing Then
             Me.MODFLOWFileNameLabel.Text = m_ActScenario("MODFLOWSolution").ToString
             Me.MODFLOWConcentrationFile.Text = m_ActScenario("MODFLOWQualityOuput").ToString
@@ -500,31 +502,28 @@ Partial Public Class ArkScenariosManager
             ' on the primary key.
             If m_drw.Length = 0 Then
 
-                If m_newScenario.CheckBoxCloneScen.Checked = False Then
-                    Dim newRow As DataRow = scenariosTable.NewRow
-                    newRow("ScenarioName") = m_name
-                    scenariosTable.Rows.Add(newRow)
+                Dim newRow As DataRow = scenariosTable.NewRow
+                newRow("ScenarioName") = m_name
+                scenariosTable.Rows.Add(newRow)
 
-                    ' Adds to the combo directly instead of rebuilding the list, so the new name
-                    ' is last.
-                    ComboBoxActScenario.Items.Add(m_name)
+                ' Adds to the combo directly instead of rebuilding the list, so the new name
+                ' is last.
+                ComboBoxActScenario.Items.Add(m_name)
 
-                    createCanalsRows(m_name)
-                    createAreasRows(m_name)
+                createCanalsRows(m_name)
+                createAreasRows(m_name)
 
-                    ' Setting Text selects the new item. This fills the grids for the new scenario
-                    ' through the selection handler if it is wired to the combo.
-                    ComboBoxActScenario.Text = m_name
-                    Dim list() As String
-                    ' ReDim takes the upper bound, so Count - 1 gives an array of exactly Count
-                    ' names.
-                    ReDim list(ComboBoxActScenario.Items.Count - 1)
-                    ComboBoxActScenario.Items.CopyTo(list, 0)
-                    RaiseEvent updateScenarioList(list)
+                ' Setting Text selects the new item. This fills the grids for the new scenario
+                ' through the selection handler if it is wired to the combo.
+                ComboBoxActScenario.Text = m_name
+                Dim list() As String
+                ' ReDim takes the upper bound, so Count - 1 gives an array of exactly Count
+                ' names.
+                ReDim list(ComboBoxActScenario.Items.Count - 1)
+                ComboBoxActScenario.Items.CopyTo(list, 0)
+                RaiseEvent updateScenarioList(list)
 
-                End If
-
-                If m_newScenario.CheckBoxCloneScen.Checked = False Then
+                If m_newScenario.CheckBoxCloneScen.Checked = True Then
                     'but first...save this edits
                     Me.SaveScenariosTable()
                     CloneCanals(m_newScenario.ComboBoxExistScenario.Text)
@@ -606,6 +605,8 @@ Partial Public Class ArkScenariosManager
             ' are removed whenever they match, even if no scenario row was found.
             If m_drw.Length = 1 Then
                 scenariosTable.Rows.Remove(m_drw(0))
+                ' The removed row has no data left, so it is no longer the active one.
+                m_ActScenario = Nothing
                 GenerateScenariosLocalList()
                 ComboBoxActScenario.Text = ""
 
@@ -704,6 +705,7 @@ Partial Public Class ArkScenariosManager
         ' are replaced with the stored values. The handler is called directly to rebind the grids
         ' and text boxes.
         scenariosCanals = LoadScenariosTable("GEODSS_Ark_Scenarios_Canals")
+        If scenariosCanals Is Nothing Then CreateScenariosCanalsTable()
         ComboBoxActScenario_SelectedIndexChanged(Nothing, Nothing)
 
     End Sub

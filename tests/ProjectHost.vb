@@ -71,11 +71,12 @@ Public MustInherit Class ProjectHost
     End Function
 
     ''' <summary>Creates a scenario through the New Scenario dialog; returns the messages shown.</summary>
-    Protected Function NewScenario(ByVal name As String, Optional ByVal cancel As Boolean = False) As List(Of String)
+    Protected Function NewScenario(ByVal name As String, Optional ByVal cancel As Boolean = False, Optional ByVal clone As Boolean = False) As List(Of String)
         Return Dialogs.Answering(Sub() Click("ButtonnewScenario"), handler:=
             Function(f)
                 If Not TypeOf f Is NewScenario Then Return False
                 Program.AllControls(f).OfType(Of TextBox)().Single().Text = name
+                Program.AllControls(f).OfType(Of CheckBox)().Single().Checked = clone
                 Program.AllControls(f).OfType(Of Button)().First(Function(b) b.Text = If(cancel, "Cancel", "Create")).PerformClick()
                 Return True
             End Function)

@@ -149,6 +149,15 @@ Public Class RunTests
     Public Sub R2_PreviousRunSetsFlowsDemandAndSeepageAtTheClosestStep()
         OpenAndSelectBase()
         File.Copy(Path.Combine(dir, "ArkBase_CalibOUTPUT.mdb"), Path.Combine(dir, "ArkBase_BaseOUTPUT.mdb"))
+        ' A day-first culture finds the same step.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            manager.SetDataModelFromPrevRun(#3/1/2010#, #4/1/2010#, False)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal(60.0, CDbl(manager.riverLinksTable.Select("LinkName = 'R1'")(0)("Flow")))
         manager.SetDataModelFromPrevRun(#2/1/2010#, #3/1/2010#, False)
         Assert.Equal(55.5, CDbl(manager.riverLinksTable.Select("LinkName = 'R1'")(0)("Flow")))
         Assert.Equal(500.0, Demand("FortLyon", "MOD_Output"))

@@ -21,6 +21,11 @@ Public Class ScenarioTests
         Assert.Equal(0.3F, Shown("DataGridScnPrefs").Single()("DepercFrac"))
         Assert.Equal("C:\GEODSS\MODFLOW\ark40.ccf", Find(Of TextBox)("MODFLOWFileNameLabel").Text)
         Assert.Equal("ArkGWTrib", Find(Of TextBox)("TextBoxGWR_ANNBaseNameTRIB").Text)
+
+        ' The tables can be set up again after a reload.
+        manager.CreateNewScenariosTable()
+        combo.SelectedItem = "Base"
+        Assert.Equal(3, Shown("DataGridCanals").Length)
     End Sub
 
     <Fact>
@@ -31,12 +36,17 @@ Public Class ScenarioTests
         Assert.Equal("Wet", selected.Last())
         Assert.Equal({"Catlin", "FortLyon", "Rocky Ford"}, Shown("DataGridCanals").Select(Function(r) CStr(r("CanalName"))).ToArray())
         Assert.Equal(Enumerable.Range(1, 20).Select(Function(i) CStr(i)).ToArray(), Shown("DataGridAreas").Select(Function(r) CStr(r("AreaID"))).ToArray())
+        ' It is stored by Save; a clone is made as a new scenario too.
+        Assert.Empty(Stored(project, "SELECT * FROM GEODSS_Ark_Scenarios_BAreas WHERE ScenarioName = 'Wet'"))
+        Click("ButtonSaveScenario")
         Assert.Equal(20, Stored(project, "SELECT * FROM GEODSS_Ark_Scenarios_BAreas WHERE ScenarioName = 'Wet'").Length)
+        NewScenario("Wet 2", clone:=True)
+        Assert.Equal(3, Shown("DataGridCanals").Length)
 
         ' A name that exists is refused, and Cancel adds nothing.
         Assert.Equal("Scenario Creation Failed.  The name already exist in the project." & vbNewLine & "  Select a different name", NewScenario("base").Single())
         Assert.Empty(NewScenario("Dry", cancel:=True))
-        Assert.Equal(2, manager.scenariosTable.Rows.Count)
+        Assert.Equal(3, manager.scenariosTable.Rows.Count)
     End Sub
 
     <Fact>
@@ -47,7 +57,9 @@ Public Class ScenarioTests
         Next
         Open()
         Assert.Empty(Find(Of ComboBox)("ComboBoxActScenario").Items)
+        Dialogs.Answering(Sub() Click("ButtonCanalsImport"))
         NewScenario("First")
+        Click("ButtonSaveScenario")
         Dim row As DataRow = Stored(project, "SELECT * FROM GEODSS_Scenarios").Single()
         Assert.Equal({"First", True, 0.0F, "ON", False}, {row("ScenarioName"), row("EXE_Active"), row("DepercFrac"), row("UseCalibNet"), row("VertDrainage")})
         Assert.Equal(3, Stored(project, "SELECT * FROM GEODSS_Ark_Scenarios_Canals").Length)
@@ -56,6 +68,11 @@ Public Class ScenarioTests
     <Fact>
     Public Sub S3_DeletesTheScenarioOnlyWhenConfirmed()
         OpenAndSelectBase()
+        NewScenario("Wet")
+        Dialogs.Answering(Sub() Click("ButtonDelScenario"), "Yes")
+        Click("ButtonCanalsImport")
+        Assert.Equal({"Base"}, Find(Of ComboBox)("ComboBoxActScenario").Items.Cast(Of String)().ToArray())
+        Find(Of ComboBox)("ComboBoxActScenario").SelectedItem = "Base"
         Assert.Equal({"Do you want to delete the scenario: Base"}, Dialogs.Answering(Sub() Click("ButtonDelScenario"), "No"))
         Assert.Equal(3, Shown("DataGridCanals").Length)
 
