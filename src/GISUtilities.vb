@@ -17,8 +17,8 @@ Imports System.Windows.Forms
 Public Class GISUtilities
 
     ''' <summary>
-    ''' Returns the first layer of the first map, or the first member when that layer is a group, so
-    ''' the map must hold at least one layer.
+    ''' Returns a new feature layer with its properties cleared. The first map is read for its first
+    ''' layer, or the first member when that layer is a group, so it must hold at least one layer.
     ''' </summary>
     Public Shared Function NewFeatureLayer(ByVal Application As IApplication) As IFeatureLayer
         ' Create a new feature layer object
@@ -39,7 +39,6 @@ Public Class GISUtilities
         Else
             pLayer = pMap.Layer(0)
         End If
-        pFLayer = pLayer
 
         ' The first property that rejects Nothing raises, and the Catch skips every assignment
         ' after it without reporting.
@@ -675,22 +674,27 @@ ErrorHandler:
         pDisplay.DrawPoint(pGeometry)
     End Sub
     ''' <summary>
-    ''' Returns False for an empty layer name or a missing field. Otherwise it is True at the first
+    ''' Returns False for an empty layer name, a missing layer or a missing field. Otherwise it is True at the first
     ''' non-null value, which scans the whole class when every value is null.
     ''' </summary>
     Public Shared Function IsPopulatedField(ByVal m_app As IApplication, ByVal layerName As String, ByVal fieldName As String) As Boolean
         If (layerName <> "") Then
             Dim pLayer As ILayer = GetLayer(m_app, layerName)
             Dim pFL As IFeatureLayer = pLayer
+            If pFL Is Nothing Then Return False
             Dim pFC As IFeatureClass = pFL.FeatureClass
             Dim index As Integer = pFC.FindField(fieldName)
             If (index = -1) Then Return False
             Dim pFCursor As IFeatureCursor = pFC.Search(Nothing, False)
             Dim pF As IFeature = pFCursor.NextFeature
-            Do Until pF Is Nothing
-                If (Not IsDBNull(pF.Value(index))) Then Return True
-                pF = pFCursor.NextFeature
-            Loop
+            Try
+                Do Until pF Is Nothing
+                    If (Not IsDBNull(pF.Value(index))) Then Return True
+                    pF = pFCursor.NextFeature
+                Loop
+            Finally
+                If IsComObject(pFCursor) Then ReleaseComObject(pFCursor)
+            End Try
         End If
         Return False
     End Function
@@ -793,6 +797,7 @@ ErrorHandler:
         End With
 
         pFeatureCursor = pFeatureClassFROM.Search(pSpatialFilter, False)
+        Return pFeatureCursor
 
     End Function
 End Class

@@ -30,7 +30,7 @@ Public Class MyDBUtils
         Else
             ' A path ending in "accdb" uses the ACE provider; any other path, such as an .mdb
             ' file, uses the Jet 4.0 provider.
-            If (m_database.EndsWith("accdb")) Then
+            If (m_database.EndsWith("accdb", StringComparison.OrdinalIgnoreCase)) Then
                 conn.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data source=" & m_database
             Else
                 conn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data source=" & m_database
@@ -127,6 +127,7 @@ Public Class MyDBUtils
             CloseDBConnection()
             Return rtnNum
         Catch ex As Exception
+            CloseDBConnection()
             If Not silent Then
                 MessageBox.Show(ex.Message)
             End If
@@ -171,9 +172,11 @@ Public Class MyDBUtils
         queryString = queryString & " );"
 
         cmd.CommandText = queryString
-        retVal = cmd.ExecuteNonQuery()
-
-        CloseDBConnection()
+        Try
+            retVal = cmd.ExecuteNonQuery()
+        Finally
+            CloseDBConnection()
+        End Try
 
         Return retVal
     End Function
@@ -236,7 +239,12 @@ Public Class MyDBUtils
             cmd.CommandText = querystring
 
             ' Returns the total number of rows affected across all inserts.
-            retVal = retVal + cmd.ExecuteNonQuery()
+            Try
+                retVal = retVal + cmd.ExecuteNonQuery()
+            Catch
+                CloseDBConnection()
+                Throw
+            End Try
         Next
 
         CloseDBConnection()
@@ -329,7 +337,7 @@ Public Class MyDBUtils
         DBTables = conn.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
 
         Dim m_table() As DataRow =
-        DBTables.Select("TABLE_NAME = '" & tablename & "'")
+        DBTables.Select("TABLE_NAME = '" & Replace(tablename, "'", "''") & "'")
 
         CloseDBConnection()
         If m_table.Length = 0 Then

@@ -170,7 +170,7 @@ ErrHandler:
                     'or a location (a dir) on which we can look for a sde connection
                     'sde doesn't support workspace factory, it can however be queried with
                     'GX objects
-                    pGxCatalog = Nothing
+                    pGxCatalog = New GxCatalog
                     pWorkspaceGDB = pGxCatalog.GetObjectFromFullName(sConnect, CatalogError)
                     pFeatWksp2 = pWorkspaceGDB.Workspace
 
@@ -394,7 +394,7 @@ ErrHandler:
     ''' sOutDir and sOutName are replaced by the parent and file name split from sInString. The
     ''' values passed in are never read.
     ''' </summary>
-    Public Function CanCreateFile(ByVal sInString As String, ByVal sType As String, ByVal sOutDir As String, ByVal sOutName As String, ByVal bQueryOverwrite As Boolean) As Boolean
+    Public Function CanCreateFile(ByVal sInString As String, ByVal sType As String, ByRef sOutDir As String, ByRef sOutName As String, ByVal bQueryOverwrite As Boolean) As Boolean
         Dim fso
 
         fso = CreateObject("Scripting.FileSystemObject")
@@ -433,7 +433,7 @@ ErrHandler:
         End If
     End Function
 
-    Public Function ResolveOutputFileName(ByVal sInString As String, ByVal sOutDir As String, ByVal sOutName As String) As Boolean
+    Public Function ResolveOutputFileName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String) As Boolean
         Dim fso
         Dim sTampName As String
 
@@ -441,7 +441,7 @@ ErrHandler:
         ResolveOutputFileName = CanCreateFile(sInString, "FILE", sOutDir, sOutName, True)
     End Function
 
-    Public Function ResolveOutputRasterName(ByVal sInString As String, ByVal sOutDir As String, ByVal sOutName As String, ByVal bWriteTemp As Boolean) As Boolean
+    Public Function ResolveOutputRasterName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String, ByRef bWriteTemp As Boolean) As Boolean
         Dim fso
         Dim sTampName As String
 
@@ -476,7 +476,7 @@ ErrHandler:
         IsTempRasterName = (InStr(UCase(sName), "<TEMPORARY") > 0)
     End Function
 
-    Public Function ResolveOutputShapefileName(ByVal sInString As String, ByVal sOutDir As String, ByVal sOutName As String) As Boolean
+    Public Function ResolveOutputShapefileName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String) As Boolean
         Dim fso
         Dim sExt As String
         Dim lRet As Long
@@ -493,13 +493,13 @@ ErrHandler:
         ResolveOutputShapefileName = CanCreateFile(sInString, "Shapefile", sOutDir, sOutName, True)
     End Function
 
-    Public Function ResolveOutputTinName(ByVal sInString As String, ByVal sOutDir As String, ByVal sOutName As String) As Boolean
+    Public Function ResolveOutputTinName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String) As Boolean
         Dim lRet As Long
 
         ResolveOutputTinName = CanCreateFile(sInString, "Tin", sOutDir, sOutName, True)
     End Function
 
-    Public Function ResolveOutputFeatureClassName(ByVal sInString As String, ByVal sOutCat As String, ByVal sOutWSName As String, ByVal sOutDSName As String, ByVal sOutFCName As String, ByVal bQueryOverwrite As Boolean) As Boolean
+    Public Function ResolveOutputFeatureClassName(ByVal sInString As String, ByRef sOutCat As String, ByRef sOutWSName As String, ByRef sOutDSName As String, ByRef sOutFCName As String, ByVal bQueryOverwrite As Boolean) As Boolean
         Dim fso As Scripting.FileSystemObject
         Dim fwspc As IFeatureWorkspace
 
@@ -671,7 +671,7 @@ ErrHandler:
         Dim pFields As IFields
 
         ' The class is always Z-aware and never M-aware, whatever the caller's data.
-        pFields = CreateBasicFields(shapeType, False, True, pDomain) 'http://arcscripts.esri.com/details.asp?dbid=12123
+        pFields = CreateBasicFields(shapeType, False, True, pDomain.SpatialReference) 'http://arcscripts.esri.com/details.asp?dbid=12123
 
         '//create feature class in the dataset
         pFClass = pFD.CreateFeatureClass(name, pFields, clsid, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
@@ -689,7 +689,7 @@ ErrHandler:
     ''' indexes. lOutStartFieldIndex is the output field count before any field is added, which is
     ''' where the first copied field lands.
     ''' </summary>
-    Public Sub CopyFeatureClassFields(ByVal pInFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal pOutFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal lOutStartFieldIndex As Long, ByVal pCopiedFieldIndexes As Collection)
+    Public Sub CopyFeatureClassFields(ByVal pInFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal pOutFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByRef lOutStartFieldIndex As Long, ByRef pCopiedFieldIndexes As Collection)
         On Error GoTo ErrHandler
         Dim l As Long
         Dim pInFields As IFields
@@ -754,7 +754,7 @@ ErrHandler:
     Public Function CreateAccessFeatureClass(ByVal pFDS As ESRI.ArcGIS.Geodatabase.IFeatureDataset, ByVal sFCName As String, ByVal shapeType As ESRI.ArcGIS.Geometry.esriGeometryType, ByVal hasM As Boolean, ByVal hasZ As Boolean, ByVal pDomain As ESRI.ArcGIS.Geometry.IEnvelope) As ESRI.ArcGIS.Geodatabase.IFeatureClass
 
         Dim pFields As IFields
-        pFields = CreateBasicFields(shapeType, hasM, hasZ, pDomain)
+        pFields = CreateBasicFields(shapeType, hasM, hasZ, pDomain.SpatialReference)
 
         Dim clsid As UID
         clsid = New UID
@@ -1031,7 +1031,7 @@ NO:
 
         Dim CatalogError As Long
 
-        oCatalog = Nothing
+        oCatalog = New GxCatalog
         oDbFolder = oCatalog.GetObjectFromFullName("Database Connections", CatalogError)
         GetConnectionsFolder = oDbFolder.Path
 
@@ -1082,7 +1082,7 @@ ErrHandler:
         Dim pGxCatalog As IGxCatalog
         Dim CatalogError As Long
 
-        pGxCatalog = Nothing
+        pGxCatalog = New GxCatalog
         pWorkspaceGDB = pGxCatalog.GetObjectFromFullName(sConnect, CatalogError)
 
         OpenSDEWorkspaceWithConnection = pWorkspaceGDB.Workspace
@@ -1144,6 +1144,8 @@ ErrHandler:
             End If
             pFCur.InsertFeature(pFBuf)  'Add the feature
         Next
+        pFCur.Flush()
+        If System.Runtime.InteropServices.Marshal.IsComObject(pFCur) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFCur)
     End Sub
 
     Public Sub AddMultipleShapeToFeatureClassAndValues(ByVal ThePolyGeometry As ESRI.ArcGIS.Geometry.IGeometryCollection, _
@@ -1170,6 +1172,8 @@ ErrHandler:
 
             pFCur.InsertFeature(pFBuf)  'Add the feature
         Next
+        pFCur.Flush()
+        If System.Runtime.InteropServices.Marshal.IsComObject(pFCur) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFCur)
     End Sub
 
     Public Sub AddShapeToFeatureClass(ByVal ThePolyGeometry As ESRI.ArcGIS.Geometry.IGeometryCollection, _
@@ -1188,6 +1192,8 @@ ErrHandler:
             pFCur.InsertFeature(pFBuf)  'Add the feature
 
         Next
+        pFCur.Flush()
+        If System.Runtime.InteropServices.Marshal.IsComObject(pFCur) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFCur)
     End Sub
 
     '/*---------------------------------------------------------------------------
@@ -1403,10 +1409,11 @@ errHndl:
         End If
         Exit Function
 ErrHandler:
-        ' sStep tells the two failures apart. An error while the class is being opened counts as
-        ' "name is free" and returns True. Any error after that step, such as the prompt or the
-        ' delete, is stored as code 1 with the error text and returns False.
-        If sStep = "OPEN" Then
+        ' sStep tells the two failures apart. An error while the class is being opened in a
+        ' workspace counts as "name is free" and returns True. No workspace, or any error after
+        ' that step, such as the prompt or the delete, is stored as code 1 with the error text and
+        ' returns False.
+        If sStep = "OPEN" And Not pWS Is Nothing Then
             'open feature class error, we can create the class then
             CanCreateGDBFeatureClass = True
         Else
@@ -1570,9 +1577,9 @@ ErrHandler:
                        Optional ByVal iRasterBand As Integer = 0, _
                        Optional ByRef ppNumCols As Double = 0, _
                        Optional ByRef ppNumRows As Double = 0, _
-                       Optional ByVal ppPixelType As ESRI.ArcGIS.Geodatabase.rstPixelType = 0, _
-                       Optional ByVal ppCellSizeX As Double = 0, _
-                       Optional ByVal ppCellSizeY As Double = 0) As Object
+                       Optional ByRef ppPixelType As ESRI.ArcGIS.Geodatabase.rstPixelType = 0, _
+                       Optional ByRef ppCellSizeX As Double = 0, _
+                       Optional ByRef ppCellSizeY As Double = 0) As Object
         On Error GoTo ErrHandler
         Dim pRasterRaster As IRaster = pRaster
         Dim pRasterBandCollection As IRasterBandCollection = pRasterRaster
@@ -1694,9 +1701,11 @@ ErrHandler:
                 Next
             Else
                 failed = True
+                convCon.Close()
                 Exit Sub
             End If
         End If
+        convCon.Close()
         failed = False
     End Sub
 

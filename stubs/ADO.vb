@@ -11,6 +11,10 @@ Namespace ADODB
             DatabasePath = ADOX.Catalog.PathOf(ConnectionString)
             If Not IO.File.Exists(DatabasePath) Then Throw New COMException("Could not find file '" & DatabasePath & "'.")
         End Sub
+
+        Public Sub Close()
+            DatabasePath = Nothing
+        End Sub
     End Class
 End Namespace
 

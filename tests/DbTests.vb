@@ -48,6 +48,7 @@ Public Class DbTests
 
         Assert.Null(db.GetTableFromDB("SELECT * FROM Nowhere", "N", True))
         Assert.Equal(0, db.ExecuteQuery("UPDATE Nowhere SET A = 1", True))
+        Assert.Equal(ConnectionState.Closed, CType(db.conn.State, ConnectionState))
 
         ' Only the exact name is dropped, then all the rest.
         Assert.Equal(0, db.DeleteExistingTables("beta"))

@@ -36,6 +36,8 @@ Public Class GisHelperTests
         Assert.Same(group.LayerList(1), GISUtilities.GetLayer(app, "modsim_canals"))
         Assert.Equal({"Layer: Nope not found in the active map.  Check the name"}, Dialogs.Answering(Sub() Assert.Null(GISUtilities.GetLayer(app, "Nope"))))
         Assert.Empty(Dialogs.Answering(Sub() Assert.Null(GISUtilities.GetLayer(app, "Nope", True))))
+        Dialogs.Answering(Sub() Assert.False(GISUtilities.IsPopulatedField(app, "Nope", "BufferID")))
+        Assert.Equal(1, CType(GISUtilities.SelectFeatures("", gauges, New Envelope With {.XMax = 20, .YMax = 20}), IFeatureCursor).NextFeature().OID)
         Assert.True(GISUtilities.IsAModsimLayer("MODSIM_GAUGES"))
         Assert.True(GISUtilities.IsAModsimLayer("Ark_Net_Junctions"))
         Assert.False(GISUtilities.IsAModsimLayer("Gauges"))
@@ -91,14 +93,16 @@ Public Class GisHelperTests
         GISUtilities.FlashFeature(map, closest)
         Assert.Equal(2, display.Drawn.Count)
 
-        ' NewFeatureLayer hands back the first layer of the first map, cleared.
+        ' NewFeatureLayer hands back a new layer, cleared; the map's layers keep their own.
         Dim other As New Application
         Dim first As New FeatureLayer With {.Name = "Gauges", .FeatureClass = gauges}
         Dim holder As New GroupLayer With {.Name = "Group"}
         holder.LayerList.Add(first)
         CType(other.Document, MxDocument).MapList(0).AddLayer(holder)
-        Assert.Same(first, GISUtilities.NewFeatureLayer(other))
-        Assert.Equal({Nothing, Nothing, False}, {first.Name, first.FeatureClass, first.Visible})
+        Dim made As IFeatureLayer = GISUtilities.NewFeatureLayer(other)
+        Assert.NotSame(first, made)
+        Assert.Equal({Nothing, Nothing, False}, {made.Name, made.FeatureClass, made.Visible})
+        Assert.Equal({"Gauges", gauges}, {first.Name, first.FeatureClass})
     End Sub
 
     <Fact>
@@ -113,6 +117,10 @@ Public Class GisHelperTests
         Assert.Equal("FOLDER", db.GetWorkspaceCategory(dir & "\roads"))
         NewDatabase(Path.Combine(dir, "g.mdb"))
         Assert.Equal("PERSONAL GEODATABASE", db.GetWorkspaceCategory(dir & "\g.mdb\fc"))
+        Dim category As String = "", workspace As String = "", dataset As String = "", className As String = ""
+        Assert.True(db.ResolveOutputFeatureClassName(dir & "\g.mdb\rivers", category, workspace, dataset, className, False))
+        Assert.Equal({"PERSONAL GEODATABASE", "rivers"}, {category, className})
+        Assert.EndsWith("g.mdb", workspace)
 
         ' An existing output is refused, or replaced when the user agrees; a missing folder is refused.
         File.WriteAllText(Path.Combine(dir, "out.txt"), "x")
@@ -184,6 +192,7 @@ Public Class GisHelperTests
         Dim copied As New Collection
         Dim target As IFeatureClass = db.CreateOutFClass("PERSONAL GEODATABASE", Path.Combine(dir, "made.mdb"), "", "copy", esriGeometryType.esriGeometryPolygon, False, False, Nothing)
         db.CopyFeatureClassFields(fc, target, 0, copied)
+        Assert.Equal(2, copied.Count)
         Assert.True(target.FindField("Name") >= 0 AndAlso target.FindField("Depth") >= 0)
 
         ' Datasets by name, and deletion.

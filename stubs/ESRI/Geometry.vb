@@ -26,6 +26,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IEnvelope
         Sub CenterAt(ByVal p As IPoint)
         Property Height As Double
+        Property SpatialReference As ISpatialReference
         Property Width As Double
     End Interface
 
@@ -100,6 +101,8 @@ Namespace ESRI.ArcGIS.Geometry
         Implements IEnvelope, IGeometry
 
         Public XMin, XMax, YMin, YMax As Double
+
+        Public Property SpatialReference As ISpatialReference Implements IEnvelope.SpatialReference
 
         Public Property Width As Double Implements IEnvelope.Width
             Get

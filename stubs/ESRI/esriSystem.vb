@@ -76,4 +76,17 @@ Namespace ESRI.ArcGIS.Catalog
     Public Interface IGxRemoteDatabaseFolder
         ReadOnly Property Path As String
     End Interface
+
+    ''' <summary>
+    ''' The host's catalog of connections. Here no database server is connected, so no name is
+    ''' found: GetObjectFromFullName answers Nothing with no object found.
+    ''' </summary>
+    Public Class GxCatalog
+        Implements IGxCatalog
+
+        Public Function GetObjectFromFullName(ByVal name As String, ByRef numFound As Integer) As Object Implements IGxCatalog.GetObjectFromFullName
+            numFound = 0
+            Return Nothing
+        End Function
+    End Class
 End Namespace
