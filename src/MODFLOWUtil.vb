@@ -202,8 +202,8 @@ Public Class MODFLOWUtil
     ''' <summary>
     ''' Mass for a cell as flux times concentration. Layers 0 and -1 count only negative flux where
     ''' the layer's concentration is not negative: 0 sums all such layers, -1 returns the first one.
-    ''' A positive layer multiplies that layer's value and concentration as they are. Reads the
-    ''' per-layer layout (step)(layer)(cell).
+    ''' A positive layer multiplies that layer's value and concentration as they are. Values are
+    ''' read through CalcFlux, so both budget layouts serve.
     ''' </summary>
     Private Function CalcMass(ByRef m_Values As Object, ByVal TimeStep As Integer, ByVal CellNum As Integer, ByVal layer As Integer, Optional ByVal DrainVOL As Boolean = False) As Object
         Dim lay As Integer
@@ -217,7 +217,7 @@ Public Class MODFLOWUtil
 
             For lay = 1 To Me.Nlay
                 phi = Me.ConcentrationValue(TimeStep, CellNum, lay)
-                flx = m_Values(TimeStep)(lay)(CellNum)
+                flx = CalcFlux(m_Values, TimeStep, CellNum, lay, False)
                 ' validConc here describes only this layer's concentration, set by the call just
                 ' above. Outflows of -2 at concentration 3 in layer 1 and -1 at 5 in layer 2 give
                 ' -11 for layer 0 and -6 for layer -1.
@@ -234,15 +234,15 @@ Public Class MODFLOWUtil
                 ' negative values over all layers; ComputeAgregate passes layer 2 here.
                 If DrainVOL Then           'for Drain Cells, ck>0 -> Gck = Vk * Ck+1   (Ck+1 non lineary increased with Vk) Ck = Gck / Vk
                     For lay = 1 To Me.Nlay
-                        vol = m_Values(TimeStep)(lay)(CellNum)
+                        vol = CalcFlux(m_Values, TimeStep, CellNum, lay, False)
                         'only concentration in header cell
                         If validConc And vol < 0 Then
                             'only exit water carries mass
-                            CalcMass += m_Values(TimeStep)(lay)(CellNum) * phi
+                            CalcMass += CalcFlux(m_Values, TimeStep, CellNum, lay, False) * phi
                         End If
                     Next lay
                 Else
-                    CalcMass = m_Values(TimeStep)(layer)(CellNum) * phi
+                    CalcMass = CalcFlux(m_Values, TimeStep, CellNum, layer, False) * phi
                 End If
             Else                                                    'the velocity vector in the MT3D files have a different sign, so the mass calculation is the STORAGE DS6 minus the mass input (in stream any interface and ET)
                 'the plus cell flows are negative
@@ -362,15 +362,15 @@ Public Class MODFLOWUtil
         Dim CellNo As Integer
 
         ' Cell numbers are 1-based and row-major: row 3, column 5 with 20 columns is (3-1)*20+5 =
-        ' 45. The arrays are indexed (step)(cell), without a layer.
+        ' 45. The values are summed over the layers.
         CellNo = (QRow - 1) * Ncol + QCol
         Debug.Indent()
         Debug.Write("Cell Number: " & CellNo & "/n")
-        Debug.Write(" River Rech:  " & RiverFluxVals(QTS)(CellNo) & "/n")
-        Debug.Write("Rech: " & RechFluxVals(QTS)(CellNo) & "/n")
-        Debug.Write("Wells: " & WellsFluxVals(QTS)(CellNo) & "/n")
-        Debug.Write("ET: " & ETFluxVals(QTS)(CellNo) & "/n")
-        Debug.Write("GenHed: " & DrainFluxVals(QTS)(CellNo) & "/n")
+        Debug.Write(" River Rech:  " & RiverFluxValue(QTS, CellNo) & "/n")
+        Debug.Write("Rech: " & RechFluxValue(QTS, CellNo) & "/n")
+        Debug.Write("Wells: " & WellsFluxValue(QTS, CellNo) & "/n")
+        Debug.Write("ET: " & ETFluxValue(QTS, CellNo) & "/n")
+        Debug.Write("GenHed: " & DrainFluxValue(QTS, CellNo) & "/n")
 
         Debug.Unindent()
     End Sub
@@ -556,6 +556,7 @@ Public Class MODFLOWUtil
                             GHeadsFluxVals(Fsp) = tempBuff.Clone
                         Case Else
                             MsgBox("Error finding corresponding variable value", MsgBoxStyle.Critical)
+                            FileStr.Close()
                             Return
                     End Select
                     'read 4 dumy integers
@@ -567,6 +568,7 @@ Public Class MODFLOWUtil
                     If TempSum <> Readed Then
                         MsgBox("The number read from file at time step " & Fsp & vbCr & _
                         "is not the expected. There might be and error reading XXXX.ccf file", MsgBoxStyle.Critical)
+                        FileStr.Close()
                         Return
                     End If
 
@@ -1108,7 +1110,7 @@ Public Class MODFLOWUtil
     Public Sub RUN_MODFLOW()
         ' Blocks the calling thread until the model exits; the model input is FileNameBase &
         ' ".mfs".
-        Call ShellAndWait("C:\ModelRunner\modflow96 " & FileNameBase & ".mfs", AppWinStyle.NormalNoFocus)
+        Call ShellAndWait("C:\ModelRunner\modflow96 """ & FileNameBase & ".mfs""", AppWinStyle.NormalNoFocus)
     End Sub
     ''' <summary>
     ''' Starts a program and waits for it with no time limit. If the process handle cannot be
@@ -1227,6 +1229,7 @@ ShellError:
             If Total <> Readed Then
                 MsgBox("The number read from file at time step " & Fsp & vbCr & _
                 "is not the expected. There might be and error reading XXXX.ccf file", MsgBoxStyle.Critical)
+                FileStr.Close()
                 Return
             End If
             RaiseEvent StepProgressBar()
@@ -1251,6 +1254,7 @@ ShellError:
             If Total <> Readed Then
                 MsgBox("The number read from file at time step " & Fsp & vbCr & _
                 "is not the expected. There might be and error reading XXXX.ccf file", MsgBoxStyle.Critical)
+                FileStr.Close()
                 Return
             End If
             ' Between steps, integers are read until one equals Total, to find the next record; if

@@ -145,6 +145,7 @@ Public Class RasterUtilsClass
             ' Any failure is logged as a missing file, including a bad header or a bad cell value.
             RasterUtilsClass.Log("Missing file: " & FileName, Log, False)
             Log.Close()
+            If Not SrRDr Is Nothing Then SrRDr.Close()
         End Try
     End Sub
 
@@ -196,7 +197,7 @@ Public Class RasterUtilsClass
             If ReadHeader Then YLLC = Split(MyfileName, " ", 2)(1)
             MyfileName = SrRDr.ReadLine
             If ReadHeader Then CS = Split(MyfileName, " ", 2)(1)
-            If ReadHeader Then MyfileName = SrRDr.ReadLine
+            MyfileName = SrRDr.ReadLine
             If ReadHeader Then Nodata = Split(MyfileName, " ", 2)(1)
 
             If NewRC = False Then
@@ -243,6 +244,7 @@ Public Class RasterUtilsClass
         Catch EX As Exception
             RasterUtilsClass.Log("Reading Error:" & FileName & " : " & EX.Message, LogFile, False)
             LogFile.Close()
+            If Not SrRDr Is Nothing Then SrRDr.Close()
 
         End Try
         LogFile.Close()
@@ -271,27 +273,30 @@ Public Class RasterUtilsClass
 
         ' The fixed file number 1 fails if number 1 is already open elsewhere.
         FileOpen(1, FileName, OpenMode.Output)
-        PrintLine(1, "ncols ", NumColsOut)
-        PrintLine(1, "nrows ", NumRowsOut)
-        PrintLine(1, "xllcorner ", XLLC.ToString("##.000000"))
-        PrintLine(1, "yllcorner", YllcForOutput.ToString("##.000000"))
-        PrintLine(1, "cellsize", CS)
-        PrintLine(1, "NODATAvalue", Nodata)
+        Try
+            PrintLine(1, "ncols ", NumColsOut)
+            PrintLine(1, "nrows ", NumRowsOut)
+            PrintLine(1, "xllcorner ", XLLC.ToString("##.000000"))
+            PrintLine(1, "yllcorner", YllcForOutput.ToString("##.000000"))
+            PrintLine(1, "cellsize", CS)
+            PrintLine(1, "NODATAvalue", Nodata)
 
 
-        For j = 1 To NumRowsOut
-            RowVal = ""
-            For i = 0 To NumColsOut - 1
-                ' Cells are read from index 0, which is the layout ReadFFromFileDays produces.
-                TmpVal = MOutValues(j)(i)
-                ' The trailing space after each value matches the row-length check in
-                ' ReadFFromFileDays.
-                RowVal = RowVal & (TmpVal.ToString("##0.0000 "))
-            Next
-            PrintLine(1, RowVal)
-        Next j
-        FileClose(1)
-        Log.Close()
+            For j = 1 To NumRowsOut
+                RowVal = ""
+                For i = 0 To NumColsOut - 1
+                    ' Cells are read from index 0, which is the layout ReadFFromFileDays produces.
+                    TmpVal = MOutValues(j)(i)
+                    ' The trailing space after each value matches the row-length check in
+                    ' ReadFFromFileDays.
+                    RowVal = RowVal & (TmpVal.ToString("##0.0000 "))
+                Next
+                PrintLine(1, RowVal)
+            Next j
+        Finally
+            FileClose(1)
+            Log.Close()
+        End Try
 
     End Sub
 

@@ -46,6 +46,27 @@ Public Class ModflowTests
         Return m
     End Function
 
+    ''' <summary>
+    ''' Concentrations of two steps, the second doubled. Cell 1: 3 and 5; cell 2: -999 (no data)
+    ''' and 4; cell 3: -1 (not valid) and 6.
+    ''' </summary>
+    Private Sub ReadConcentration(ByVal m As MODFLOWUtil)
+        Dim conc As Single() = {3, -999, -1, 1, 1, 1, 5, 4, 6, 1, 1, 1}
+        Dim total As Integer = conc.Length * 4
+        m.conFileName = Path.Combine(dir, "model.ucn")
+        Using w As New BinaryWriter(File.Create(m.conFileName))
+            w.Write(New Byte(151) {})
+            For s As Integer = 1 To 2
+                If s > 1 Then w.Write(7)
+                w.Write(total) : w.Write(New Byte(total - 1) {}) : w.Write(total)
+                w.Write(total)
+                For Each c As Single In conc : w.Write(c * s) : Next
+                w.Write(total)
+            Next
+        End Using
+        m.MODFLOWReadConcentrationDataBIN()
+    End Sub
+
     Private Shared Function Cells(ParamArray cellAndArea() As Double) As DataRow()
         Dim t As New DataTable
         t.Columns.Add("Cell", GetType(Integer))
@@ -127,26 +148,15 @@ Public Class ModflowTests
         Assert.Equal(2.5F, CSng(m.RechFluxValue(1, 5, 2)))
         Assert.Equal(1.5F, CSng(m.RechFluxValue(1, 3, 1)))
         Assert.Equal(CSng(3 + 9), CSng(m.CellStorage(1, 3)))
+        ' Masses read the same flat layout: -5 leaves cell 6 of layer 1 at concentration 2.
+        ReadConcentration(m)
+        Assert.Equal(-10.0F, CSng(m.RiverMassValue(2, n)))
     End Sub
 
     <Fact>
     Public Sub M2_ReadsConcentrationAndMasses()
         Dim m As MODFLOWUtil = ReadOldFormat()
-        ' Cell 1: 3 and 5; cell 2: -999 (no data) and 4; cell 3: -1 (not valid) and 6.
-        Dim conc As Single() = {3, -999, -1, 1, 1, 1, 5, 4, 6, 1, 1, 1}
-        Dim total As Integer = conc.Length * 4
-        m.conFileName = Path.Combine(dir, "model.ucn")
-        Using w As New BinaryWriter(File.Create(m.conFileName))
-            w.Write(New Byte(151) {})
-            For s As Integer = 1 To 2
-                If s > 1 Then w.Write(7)
-                w.Write(total) : w.Write(New Byte(total - 1) {}) : w.Write(total)
-                w.Write(total)
-                For Each c As Single In conc : w.Write(c * s) : Next
-                w.Write(total)
-            Next
-        End Using
-        m.MODFLOWReadConcentrationDataBIN()
+        ReadConcentration(m)
 
         Assert.Equal(4.0F, CSng(m.ConcentrationValue(1, 1)))
         Assert.Equal(4.0F, CSng(m.ConcentrationValue(1, 2)))

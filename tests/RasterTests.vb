@@ -52,6 +52,10 @@ Public Class RasterTests
         Dim values As Array = Nothing
         r.ReadFFromFileDays(WriteGrid("day1.asc", "1 2 3 ", "4 5 6 ", "7 8 9 "), values, New ProgressBar, True, 3, 3)
         Assert.Equal(9.0, CType(values(3), Double())(2))
+        ' A later day of the same grid skips its header.
+        r.ReadFFromFileDays(WriteGrid("day2.asc", "2 2 2 ", "3 3 3 ", "4 4 4 "), values, New ProgressBar, True, 3, 3, False)
+        Assert.Equal(2.0, CType(values(1), Double())(0))
+        r.ReadFFromFileDays(WriteGrid("day1.asc", "1 2 3 ", "4 5 6 ", "7 8 9 "), values, New ProgressBar, True, 3, 3)
 
         Dim out As String = Path.Combine(dir, "out.asc")
         r.WriteToFIle(out, False, 3, 2, values)
