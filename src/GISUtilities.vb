@@ -674,8 +674,8 @@ ErrorHandler:
         pDisplay.DrawPoint(pGeometry)
     End Sub
     ''' <summary>
-    ''' Returns False for an empty layer name, a missing layer or a missing field. Otherwise it is True at the first
-    ''' non-null value, which scans the whole class when every value is null.
+    ''' Returns False for an empty layer name, a missing layer or a missing field. Otherwise it is
+    ''' True at the first non-null value, which scans the whole class when every value is null.
     ''' </summary>
     Public Shared Function IsPopulatedField(ByVal m_app As IApplication, ByVal layerName As String, ByVal fieldName As String) As Boolean
         If (layerName <> "") Then
