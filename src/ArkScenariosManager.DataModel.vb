@@ -13,7 +13,7 @@ Partial Public Class ArkScenariosManager
     Public dBName As String
     Public baseNet As String
     Private m_dbUtils As MyDBUtils
-    Private m_DBUtil_2 As MyDBUtils
+    Private m_pumpingWellsDBUtils As MyDBUtils
     Private m_PumpingWellsDBName As String
     Private m_pumpTableName As String
     Private m_timeSeriesDBName As String
@@ -62,13 +62,13 @@ Partial Public Class ArkScenariosManager
             query = query & " WHERE (((GEODSS_Ark_Scenarios_Canals.ScenarioName)='" & Replace(ComboBoxActScenario.Text, "'", "''") & "'));"
             m_dbUtils.ExecuteQuery(query, False)
 
-            ' The pump table lives in the database behind m_DBUtil_2, so the scenario areas table
-            ' is pulled in from dBName with an IN clause.
+            ' The pump table lives in the database behind m_pumpingWellsDBUtils, so the scenario
+            ' areas table is pulled in from dBName with an IN clause.
             query = "UPDATE " & m_pumpTableName & " INNER JOIN [(SELECT * FROM GEODSS_Ark_Scenarios_BAreas IN '" & dBName & "')]. AS GEODSS_Ark_Scenarios_BAreas "
             query = query & " ON " & m_pumpTableName & ".MOD_AreaID = GEODSS_Ark_Scenarios_BAreas.AreaID "
             query = query & " SET " & m_pumpTableName & ".MOD_PumpInc = [GEODSS_Ark_Scenarios_BAreas].[Pump_Incr]/100"
             query = query & " WHERE (((GEODSS_Ark_Scenarios_BAreas.ScenarioName)='" & Replace(ComboBoxActScenario.Text, "'", "''") & "'));"
-            If Not m_DBUtil_2 Is Nothing Then m_DBUtil_2.ExecuteQuery(query, True)
+            If Not m_pumpingWellsDBUtils Is Nothing Then m_pumpingWellsDBUtils.ExecuteQuery(query, True)
         End If
 
     End Sub
@@ -189,10 +189,10 @@ Partial Public Class ArkScenariosManager
             m_dbUtils.checkForDBColumn("MODSIM_SYNC_Network_LINK", "ARK_ReturnType", "String")
         End If
 
-        If Not m_DBUtil_2 Is Nothing Then
-            m_DBUtil_2.checkForDBColumn(m_pumpTableName, "MOD_PumpInc", "Single")
-            m_DBUtil_2.checkForDBColumn(m_pumpTableName, "MOD_AreaID", "String")
-            m_DBUtil_2.checkForDBColumn(m_pumpTableName, "BufferID", "String")
+        If Not m_pumpingWellsDBUtils Is Nothing Then
+            m_pumpingWellsDBUtils.checkForDBColumn(m_pumpTableName, "MOD_PumpInc", "Single")
+            m_pumpingWellsDBUtils.checkForDBColumn(m_pumpTableName, "MOD_AreaID", "String")
+            m_pumpingWellsDBUtils.checkForDBColumn(m_pumpTableName, "BufferID", "String")
         End If
 
     End Sub
@@ -282,7 +282,7 @@ Partial Public Class ArkScenariosManager
                 SetDemandReduction()
             End If
         End If
-        If Not mi Is Nothing Then SetModeleddDemand(mi)
+        If Not mi Is Nothing Then SetModeledDemand(mi)
         If active_RechSeepPump Then SetAdjustedSeepageCoeff()
 
     End Sub
@@ -310,7 +310,7 @@ Partial Public Class ArkScenariosManager
             liteInit = True
         End If
 
-        If Not mi Is Nothing Then SetModeleddDemand(mi)
+        If Not mi Is Nothing Then SetModeledDemand(mi)
 
         If active_RechSeepPump Then
             ' The live model's step index is used as the TSIndex into the calibration output.
@@ -350,7 +350,7 @@ Partial Public Class ArkScenariosManager
         ' output as the calibration, demand comes from the running model; otherwise it comes from
         ' the previous run at the closest step.
         If baseNetOutputFile = calibNetOutputFile Then
-            SetModeleddDemand(mi)
+            SetModeledDemand(mi)
         Else
             SetPrevDemand(DemandMcNo, baseNetOutputFile) 'Sets the MOD_Output equal to nodal inflow
         End If
@@ -383,7 +383,7 @@ Partial Public Class ArkScenariosManager
         End If
 
         SetAdjustedDemand()
-        If Not mi Is Nothing Then SetModeleddDemand(mi)
+        If Not mi Is Nothing Then SetModeledDemand(mi)
         If active_RechSeepPump Then SetAdjustedSeepageCoeff()
 
     End Sub

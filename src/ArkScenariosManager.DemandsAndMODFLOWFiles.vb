@@ -88,19 +88,19 @@ Partial Public Class ArkScenariosManager
     Private Sub SetDemandReduction_WANN()
         Dim sqlQuery As String
         sqlQuery = "UPDATE Modsim_Demands SET Modsim_Demands.MOD_DiverRed = "
-        ' zone2 records whether any term was written. If only pumping is checked, the leading "+"
-        ' acts as a unary plus. If nothing is checked, " 0 " keeps the SET clause valid.
-        Dim zone2 As Boolean = False
+        ' anyTerm records whether any term was written. If only pumping is checked, the leading
+        ' "+" acts as a unary plus. If nothing is checked, " 0 " keeps the SET clause valid.
+        Dim anyTerm As Boolean = False
 
         If RadioButtonRech_Anal.Checked = True Then
             sqlQuery += " ([Modsim_Demands]![MOD_BaseOutput]-[Modsim_Demands]![MOD_BaseSeepOutput])*(" & m_ActScenario.Item("DepercFrac") & ")*[Modsim_Demands]![MOD_RechRed]  "
-            zone2 = True
+            anyTerm = True
         End If
         If CheckBoxIrrigPumping.Checked = True Then
             sqlQuery += " + [Modsim_Demands]![MOD_AddPumping]"
-            zone2 = True
+            anyTerm = True
         End If
-        If Not (zone2) Then
+        If Not anyTerm Then
             sqlQuery += " 0 "
         End If
         sqlQuery += ";"
@@ -117,7 +117,7 @@ Partial Public Class ArkScenariosManager
     End Sub
 
 
-    Private Sub SetModeleddDemand(ByVal mi As Model)
+    Private Sub SetModeledDemand(ByVal mi As Model)
         Dim cdmRow As DataRow
         Dim cdmOutputFlow As Integer
         Dim sqlQuery As String

@@ -51,7 +51,7 @@ Partial Public Class ArkScenariosManager
         Me.CheckBoxGWR_DBugOn = New System.Windows.Forms.CheckBox
         Me.TabPageResWQ = New System.Windows.Forms.TabPage
         Me.GroupBox9 = New System.Windows.Forms.GroupBox
-        Me.Button2 = New System.Windows.Forms.Button
+        Me.ButtonBrowseRTransANNs = New System.Windows.Forms.Button
         Me.TextBoxRTrans_ANNBaseName = New System.Windows.Forms.TextBox
         Me.Label9 = New System.Windows.Forms.Label
         Me.TextBoxRTran_ANNFilesPath = New System.Windows.Forms.TextBox
@@ -59,7 +59,7 @@ Partial Public Class ArkScenariosManager
         Me.CheckBoxRTran_DBugOn = New System.Windows.Forms.CheckBox
         Me.TabPageRech = New System.Windows.Forms.TabPage
         Me.GroupBoxRechANN = New System.Windows.Forms.GroupBox
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.ButtonBrowseRechANNs = New System.Windows.Forms.Button
         Me.TextBoxRech_ExpPrefix = New System.Windows.Forms.TextBox
         Me.Label1 = New System.Windows.Forms.Label
         Me.TextBoxRech_ANNPath = New System.Windows.Forms.TextBox
@@ -67,7 +67,7 @@ Partial Public Class ArkScenariosManager
         Me.CheckBoxRech_ANNDebug = New System.Windows.Forms.CheckBox
         Me.TabPageChnLoss = New System.Windows.Forms.TabPage
         Me.GroupBox1 = New System.Windows.Forms.GroupBox
-        Me.Button3 = New System.Windows.Forms.Button
+        Me.ButtonBrowseChnLossANNs = New System.Windows.Forms.Button
         Me.TextBoxChnLoss_Basename = New System.Windows.Forms.TextBox
         Me.Label5 = New System.Windows.Forms.Label
         Me.TextBoxChnLoss_ANNPath = New System.Windows.Forms.TextBox
@@ -665,7 +665,7 @@ Partial Public Class ArkScenariosManager
         '
         Me.GroupBox9.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBox9.Controls.Add(Me.Button2)
+        Me.GroupBox9.Controls.Add(Me.ButtonBrowseRTransANNs)
         Me.GroupBox9.Controls.Add(Me.TextBoxRTrans_ANNBaseName)
         Me.GroupBox9.Controls.Add(Me.Label9)
         Me.GroupBox9.Controls.Add(Me.TextBoxRTran_ANNFilesPath)
@@ -680,15 +680,15 @@ Partial Public Class ArkScenariosManager
         Me.GroupBox9.TabStop = False
         Me.GroupBox9.Text = "Reservoir WQ Transport - ANN Trained in MATLAB"
         '
-        'Button2
+        'ButtonBrowseRTransANNs
         '
-        Me.Button2.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Button2.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
-        Me.Button2.Location = New System.Drawing.Point(160, 30)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(52, 16)
-        Me.Button2.TabIndex = 24
-        Me.Button2.Text = "Browse..."
+        Me.ButtonBrowseRTransANNs.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonBrowseRTransANNs.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.ButtonBrowseRTransANNs.Location = New System.Drawing.Point(160, 30)
+        Me.ButtonBrowseRTransANNs.Name = "ButtonBrowseRTransANNs"
+        Me.ButtonBrowseRTransANNs.Size = New System.Drawing.Size(52, 16)
+        Me.ButtonBrowseRTransANNs.TabIndex = 24
+        Me.ButtonBrowseRTransANNs.Text = "Browse..."
         '
         'TextBoxRTrans_ANNBaseName
         '
@@ -761,7 +761,7 @@ Partial Public Class ArkScenariosManager
         '
         Me.GroupBoxRechANN.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBoxRechANN.Controls.Add(Me.Button1)
+        Me.GroupBoxRechANN.Controls.Add(Me.ButtonBrowseRechANNs)
         Me.GroupBoxRechANN.Controls.Add(Me.TextBoxRech_ExpPrefix)
         Me.GroupBoxRechANN.Controls.Add(Me.Label1)
         Me.GroupBoxRechANN.Controls.Add(Me.TextBoxRech_ANNPath)
@@ -776,15 +776,15 @@ Partial Public Class ArkScenariosManager
         Me.GroupBoxRechANN.TabStop = False
         Me.GroupBoxRechANN.Text = "Aquifer Recharge - ANN Trained in MATLAB"
         '
-        'Button1
+        'ButtonBrowseRechANNs
         '
-        Me.Button1.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Button1.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
-        Me.Button1.Location = New System.Drawing.Point(160, 20)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(52, 16)
-        Me.Button1.TabIndex = 24
-        Me.Button1.Text = "Browse..."
+        Me.ButtonBrowseRechANNs.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonBrowseRechANNs.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.ButtonBrowseRechANNs.Location = New System.Drawing.Point(160, 20)
+        Me.ButtonBrowseRechANNs.Name = "ButtonBrowseRechANNs"
+        Me.ButtonBrowseRechANNs.Size = New System.Drawing.Size(52, 16)
+        Me.ButtonBrowseRechANNs.TabIndex = 24
+        Me.ButtonBrowseRechANNs.Text = "Browse..."
         '
         'TextBoxRech_ExpPrefix
         '
@@ -855,7 +855,7 @@ Partial Public Class ArkScenariosManager
         '
         Me.GroupBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBox1.Controls.Add(Me.Button3)
+        Me.GroupBox1.Controls.Add(Me.ButtonBrowseChnLossANNs)
         Me.GroupBox1.Controls.Add(Me.TextBoxChnLoss_Basename)
         Me.GroupBox1.Controls.Add(Me.Label5)
         Me.GroupBox1.Controls.Add(Me.TextBoxChnLoss_ANNPath)
@@ -870,15 +870,15 @@ Partial Public Class ArkScenariosManager
         Me.GroupBox1.TabStop = False
         Me.GroupBox1.Text = "Channel Loss - ANN Trained in MATLAB"
         '
-        'Button3
+        'ButtonBrowseChnLossANNs
         '
-        Me.Button3.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Button3.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
-        Me.Button3.Location = New System.Drawing.Point(160, 30)
-        Me.Button3.Name = "Button3"
-        Me.Button3.Size = New System.Drawing.Size(52, 16)
-        Me.Button3.TabIndex = 24
-        Me.Button3.Text = "Browse..."
+        Me.ButtonBrowseChnLossANNs.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonBrowseChnLossANNs.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.ButtonBrowseChnLossANNs.Location = New System.Drawing.Point(160, 30)
+        Me.ButtonBrowseChnLossANNs.Name = "ButtonBrowseChnLossANNs"
+        Me.ButtonBrowseChnLossANNs.Size = New System.Drawing.Size(52, 16)
+        Me.ButtonBrowseChnLossANNs.TabIndex = 24
+        Me.ButtonBrowseChnLossANNs.Text = "Browse..."
         '
         'TextBoxChnLoss_Basename
         '

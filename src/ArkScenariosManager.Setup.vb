@@ -1,9 +1,9 @@
 Partial Public Class ArkScenariosManager
     Inherits System.Windows.Forms.UserControl
 
-    Private m_gridStl As New DataGridTableStyle
-    Private m_gridSt2 As DataGridTableStyle
-    Private m_gridSt3 As DataGridTableStyle
+    Private m_scenariosGridStyle As New DataGridTableStyle
+    Private m_canalsGridStyle As DataGridTableStyle
+    Private m_areasGridStyle As DataGridTableStyle
     Private m_enhanced As Boolean
     Private scenariosView As DataView
     Private scenariosViewCanals As DataView
@@ -28,7 +28,7 @@ Partial Public Class ArkScenariosManager
         m_timeSeriesDBName = timeSeriesDBName
         ANN_IO_Database = annIODatabase
         m_dbUtils = New MyDBUtils(dBName, False)
-        m_DBUtil_2 = New MyDBUtils(m_PumpingWellsDBName, False)
+        m_pumpingWellsDBUtils = New MyDBUtils(m_PumpingWellsDBName, False)
 
         ReloadBaseNetwork()
         CheckRequiredFields()
@@ -49,25 +49,25 @@ Partial Public Class ArkScenariosManager
         TextBoxGWR_ANNFilesPath.Text = BrowseFolder()
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub ButtonBrowseRTransANNs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonBrowseRTransANNs.Click
         TextBoxRTran_ANNFilesPath.Text = BrowseFolder()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub ButtonBrowseRechANNs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonBrowseRechANNs.Click
         TextBoxRech_ANNPath.Text = BrowseFolder()
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+    Private Sub ButtonBrowseChnLossANNs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonBrowseChnLossANNs.Click
         TextBoxChnLoss_ANNPath.Text = BrowseFolder()
     End Sub
 
-    Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
-    Friend WithEvents Button3 As System.Windows.Forms.Button
     Friend WithEvents ButtonANNSimulDataset As System.Windows.Forms.Button
     Friend WithEvents ButtonApplyCnst As System.Windows.Forms.Button
     Friend WithEvents ButtonBrowseANNs As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseChnLossANNs As System.Windows.Forms.Button
     Friend WithEvents ButtonBrowseMODFLOWSolution As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseRTransANNs As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseRechANNs As System.Windows.Forms.Button
     Friend WithEvents ButtonCanalsExport As System.Windows.Forms.Button
     Friend WithEvents ButtonCanalsImport As System.Windows.Forms.Button
     Friend WithEvents ButtonDelScenario As System.Windows.Forms.Button

@@ -203,13 +203,13 @@ Partial Public Class ArkScenariosManager
 
 
         'now create the DataGrid Style.  For later uses
-        If DataGridScnPrefs.TableStyles.Contains(m_gridStl) Then
+        If DataGridScnPrefs.TableStyles.Contains(m_scenariosGridStyle) Then
             ' A DataGrid rejects two table styles with the same MappingName. The previous style is
             ' removed so this method can run again after a reload.
-            DataGridScnPrefs.TableStyles.Remove(m_gridStl)
+            DataGridScnPrefs.TableStyles.Remove(m_scenariosGridStyle)
         End If
-        m_gridStl = New DataGridTableStyle()
-        With m_gridStl
+        m_scenariosGridStyle = New DataGridTableStyle()
+        With m_scenariosGridStyle
 
             .MappingName = "GEODSS_Scenarios"
             With .GridColumnStyles
@@ -277,7 +277,7 @@ Partial Public Class ArkScenariosManager
             End With
 
         End With
-        DataGridScnPrefs.TableStyles.Add(m_gridStl)
+        DataGridScnPrefs.TableStyles.Add(m_scenariosGridStyle)
 
         ' The combo list is rebuilt from the table, so it lists exactly the names stored in
         ' GEODSS_Scenarios, in row order.
@@ -328,9 +328,9 @@ Partial Public Class ArkScenariosManager
 
     Private Sub AddGridStyleCanals()
 
-        If Not m_gridSt2 Is Nothing Then DataGridCanals.TableStyles.Remove(m_gridSt2)
-        m_gridSt2 = New DataGridTableStyle
-        With m_gridSt2
+        If Not m_canalsGridStyle Is Nothing Then DataGridCanals.TableStyles.Remove(m_canalsGridStyle)
+        m_canalsGridStyle = New DataGridTableStyle
+        With m_canalsGridStyle
             .MappingName = "GEODSS_Ark_Scenarios_Canals"
             With .GridColumnStyles
                 Dim TextCol As New DataGridTextBoxColumn
@@ -353,7 +353,7 @@ Partial Public Class ArkScenariosManager
 
             End With
         End With
-        DataGridCanals.TableStyles.Add(m_gridSt2)
+        DataGridCanals.TableStyles.Add(m_canalsGridStyle)
 
     End Sub
 
@@ -377,9 +377,9 @@ Partial Public Class ArkScenariosManager
 
     Private Sub AddGridStyleBAreas()
 
-        If Not m_gridSt3 Is Nothing Then DataGridAreas.TableStyles.Remove(m_gridSt3)
-        m_gridSt3 = New DataGridTableStyle
-        With m_gridSt3
+        If Not m_areasGridStyle Is Nothing Then DataGridAreas.TableStyles.Remove(m_areasGridStyle)
+        m_areasGridStyle = New DataGridTableStyle
+        With m_areasGridStyle
             .MappingName = "GEODSS_Ark_Scenarios_BAreas"
             With .GridColumnStyles
                 Dim TextCol As New DataGridTextBoxColumn
@@ -402,7 +402,7 @@ Partial Public Class ArkScenariosManager
 
             End With
         End With
-        DataGridAreas.TableStyles.Add(m_gridSt3)
+        DataGridAreas.TableStyles.Add(m_areasGridStyle)
 
     End Sub
 

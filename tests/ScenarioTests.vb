@@ -154,7 +154,7 @@ Public Class ScenarioTests
         Dim folder As String = TestFiles.NewFolder()
         Dim ccf As String = Path.Combine(folder, "run40.ccf")
         File.WriteAllText(ccf, "")
-        Dialogs.Answering(Sub() Click("Button1"), handler:=Function(f) Dialogs.ChooseFolder(f, folder))
+        Dialogs.Answering(Sub() Click("ButtonBrowseRechANNs"), handler:=Function(f) Dialogs.ChooseFolder(f, folder))
         Dialogs.Answering(Sub() Click("ButtonBrowseMODFLOWSolution"), handler:=Function(f) Dialogs.ChooseFile(f, ccf))
         Assert.Equal(folder, Find(Of TextBox)("TextBoxRech_ANNPath").Text)
         Assert.Equal(folder, scenario("Rech_ANNFilesPath"))
