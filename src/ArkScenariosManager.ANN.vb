@@ -35,62 +35,60 @@ Partial Public Class ArkScenariosManager
     ''' <remarks></remarks>
     Private Function AssignANNReturnIDToLinks(ByVal m_DataModel As String) As DataTable
         Dim myDBUtils As New MyDBUtils(m_DataModel, False)
-        Dim modsimLinksTable As DataTable
 
-        Dim mystr As String = ""
+        Dim query As String = ""
         '-- Clear the existing ANNReturn & ARK_ReturnType values
-        mystr = "UPDATE Modsim_Streams INNER JOIN MODSIM_SYNC_Network_LINK ON Modsim_Streams.MOD_Name = MODSIM_SYNC_Network_LINK.Name " &
+        query = "UPDATE Modsim_Streams INNER JOIN MODSIM_SYNC_Network_LINK ON Modsim_Streams.MOD_Name = MODSIM_SYNC_Network_LINK.Name " &
                 "SET MODSIM_SYNC_Network_LINK.ANNReturn = null, MODSIM_SYNC_Network_LINK.ARK_ReturnType = null;"
         ' Clearing both fields on every joined link first means a link whose stream no longer sets
         ' ANNReturn ends up null, not with a value left from an earlier run.
-        myDBUtils.ExecuteQuery(mystr, False)
+        myDBUtils.ExecuteQuery(query, False)
 
         '-- Update the ANNReturn & ARK_ReturnType Fields of the Links with data from streams.
-        mystr = "UPDATE Modsim_Streams INNER JOIN MODSIM_SYNC_Network_LINK " & _
+        query = "UPDATE Modsim_Streams INNER JOIN MODSIM_SYNC_Network_LINK " & _
                 " ON Modsim_Streams.MOD_Name = MODSIM_SYNC_Network_LINK.Name " & _
                 " SET MODSIM_SYNC_Network_LINK.ANNReturn = [Modsim_Streams].[ANNReturn]" & _
                 " , MODSIM_SYNC_Network_LINK.ARK_ReturnType = [Modsim_Streams].[ARK_ReturnType];"
-        myDBUtils.ExecuteQuery(mystr, False)
+        myDBUtils.ExecuteQuery(query, False)
 
         ' This runs after the stream update, so a link name that matches both a stream and a canal
         ' takes the canal's ANNReturn. Canal links set only ANNReturn, so their ARK_ReturnType
         ' stays null from the clearing step.
-        mystr = "UPDATE Modsim_canals INNER JOIN MODSIM_SYNC_Network_LINK " & _
+        query = "UPDATE Modsim_canals INNER JOIN MODSIM_SYNC_Network_LINK " & _
                 " ON Modsim_canals.MOD_Name = MODSIM_SYNC_Network_LINK.Name " & _
                 " SET MODSIM_SYNC_Network_LINK.ANNReturn = [Modsim_canals].[ANNReturn]"
-        myDBUtils.ExecuteQuery(mystr, False)
+        myDBUtils.ExecuteQuery(query, False)
 
         ' SELECT ... INTO creates RiverLinksBufferID and cannot write over an existing table, so
         ' any old copy is dropped first.
         myDBUtils.DeleteExistingTables("RiverLinksBufferID")
         ' Flow is created as 0.0 for every row.
-        mystr = " SELECT RiverLinksFrom.LinkName, RiverLinksFrom.FromGridID, RiverLinksTo.ToGridID, RiverLinksFrom.FromNodeType, 0.0 AS Flow INTO RiverLinksBufferID"
-        mystr = mystr & " FROM ("
+        query = " SELECT RiverLinksFrom.LinkName, RiverLinksFrom.FromGridID, RiverLinksTo.ToGridID, RiverLinksFrom.FromNodeType, 0.0 AS Flow INTO RiverLinksBufferID"
+        query = query & " FROM ("
         ' The grid ID is the numeric value of the first two characters of the node's BufferID; for
         ' example, a BufferID beginning "07" gives 7. A null BufferID gives 0.
-        mystr = mystr & " SELECT MODSIM_SYNC_Network_LINK.Name AS LinkName, IIf(MODSIM_SYNC_Network_NODE!BufferID Is Not Null,Val(Left(MODSIM_SYNC_Network_NODE!BufferID,2)),0) AS FromGridID"
-        mystr = mystr & " , MODSIM_SYNC_Network_NODE.NodeType AS FromNodeType"
-        mystr = mystr & " FROM MODSIM_SYNC_Network_LINK INNER JOIN MODSIM_SYNC_Network_NODE ON MODSIM_SYNC_Network_LINK.FromNode = MODSIM_SYNC_Network_NODE.NodeName"
+        query = query & " SELECT MODSIM_SYNC_Network_LINK.Name AS LinkName, IIf(MODSIM_SYNC_Network_NODE!BufferID Is Not Null,Val(Left(MODSIM_SYNC_Network_NODE!BufferID,2)),0) AS FromGridID"
+        query = query & " , MODSIM_SYNC_Network_NODE.NodeType AS FromNodeType"
+        query = query & " FROM MODSIM_SYNC_Network_LINK INNER JOIN MODSIM_SYNC_Network_NODE ON MODSIM_SYNC_Network_LINK.FromNode = MODSIM_SYNC_Network_NODE.NodeName"
         ' ANNReturn is compared with the text 'True', so only links flagged exactly that way are
         ' kept.
-        mystr = mystr & " WHERE(((MODSIM_SYNC_Network_LINK.ANNReturn) = 'True')"
-        mystr = mystr & " )"
-        mystr = mystr & " ORDER BY MODSIM_SYNC_Network_LINK.Name"
-        mystr = mystr & " ) AS  RiverLinksFrom INNER JOIN ("
-        mystr = mystr & " SELECT MODSIM_SYNC_Network_LINK.Name AS LinkName, IIf(MODSIM_SYNC_Network_NODE!BufferID Is Not Null,Val(Left(MODSIM_SYNC_Network_NODE!BufferID,2)),0) AS ToGridID"
-        mystr = mystr & " FROM MODSIM_SYNC_Network_NODE INNER JOIN MODSIM_SYNC_Network_LINK ON MODSIM_SYNC_Network_NODE.NodeName = MODSIM_SYNC_Network_LINK.ToNode"
-        mystr = mystr & " WHERE(((MODSIM_SYNC_Network_LINK.ANNReturn) = 'True')"
-        mystr = mystr & " )"
-        mystr = mystr & " ORDER BY MODSIM_SYNC_Network_LINK.Name"
+        query = query & " WHERE(((MODSIM_SYNC_Network_LINK.ANNReturn) = 'True')"
+        query = query & " )"
+        query = query & " ORDER BY MODSIM_SYNC_Network_LINK.Name"
+        query = query & " ) AS  RiverLinksFrom INNER JOIN ("
+        query = query & " SELECT MODSIM_SYNC_Network_LINK.Name AS LinkName, IIf(MODSIM_SYNC_Network_NODE!BufferID Is Not Null,Val(Left(MODSIM_SYNC_Network_NODE!BufferID,2)),0) AS ToGridID"
+        query = query & " FROM MODSIM_SYNC_Network_NODE INNER JOIN MODSIM_SYNC_Network_LINK ON MODSIM_SYNC_Network_NODE.NodeName = MODSIM_SYNC_Network_LINK.ToNode"
+        query = query & " WHERE(((MODSIM_SYNC_Network_LINK.ANNReturn) = 'True')"
+        query = query & " )"
+        query = query & " ORDER BY MODSIM_SYNC_Network_LINK.Name"
         ' The inner join on LinkName keeps only flagged links that have both a from-node and a
         ' to-node row.
-        mystr = mystr & " ) AS RiverLinksTo ON RiverLinksFrom.LinkName = RiverLinksTo.LinkName;"
-        myDBUtils.ExecuteQuery(mystr, False)
+        query = query & " ) AS RiverLinksTo ON RiverLinksFrom.LinkName = RiverLinksTo.LinkName;"
+        myDBUtils.ExecuteQuery(query, False)
 
         ' The returned table is read back from the stored RiverLinksBufferID, so it reflects the
         ' table just built.
-        modsimLinksTable = myDBUtils.GetTableFromDB("SELECT * FROM RiverLinksBufferID", "riverLinksTable", False)
-        Return modsimLinksTable
+        Return myDBUtils.GetTableFromDB("SELECT * FROM RiverLinksBufferID", "riverLinksTable", False)
 
     End Function
     Public Enum AdjustType

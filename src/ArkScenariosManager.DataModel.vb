@@ -543,13 +543,10 @@ Partial Public Class ArkScenariosManager
         'Calculate by demandID
         m_dbUtils.DeleteExistingTables("Pumped2Months")
 
-        Dim daysPump As Object
-        daysPump = totalDays
-
         If startDate.Month = endDate.Month Then
             ' Scales the month's pumping by the step's share of the month. Example: 300 AF pumped
             ' at MOD_PumpInc 0.1 over a 10-day step in a 30-day month gives 30 * 10 / 30 = 10 AF.
-            query = "SELECT Sum(AllPumped.AF_PUMP*PumpingWells.MOD_PumpInc)*" & daysPump & "/" & nDaysStartMonth & " AS Pump_Total, PumpingWells.DemandID AS DemandID INTO Pumped2Months "
+            query = "SELECT Sum(AllPumped.AF_PUMP*PumpingWells.MOD_PumpInc)*" & totalDays & "/" & nDaysStartMonth & " AS Pump_Total, PumpingWells.DemandID AS DemandID INTO Pumped2Months "
             query = query & " FROM [(SELECT * FROM " & m_pumpTableName & " IN  '" & m_PumpingWellsDBName & "') ]. AS PumpingWells "
             query = query & " INNER JOIN [(SELECT * FROM AllPumped  IN '" & m_timeSeriesDBName & "')]. AS AllPumped ON PumpingWells.IDENT=AllPumped.IDENT"
             ' Access date literal in month/day/year order, matching the first day of the month

@@ -325,38 +325,38 @@ Partial Public Class ArkScenariosManager
         Dim dt As New DataTable
         If System.IO.File.Exists(fileName) Then
             Using sr As New System.IO.StreamReader(fileName)
-            Dim words As String()
+                Dim words As String()
 
-            Dim s As String = sr.ReadLine
-            For Each columnName As String In s.Split(",")
-                Dim n As New DataColumn
-                n.ColumnName = columnName
-                If asText Then
-                    n.DataType = GetType(String)
-                Else
-                    n.DataType = GetType(Single)
-                End If
-                dt.Columns.Add(n)
-            Next
-            s = sr.ReadLine
-            Do Until IsNothing(s)
-                Dim row As DataRow = dt.NewRow
-                words = s.Split(",")
-                For i As Integer = 0 To dt.Columns.Count - 1
-                    If asText = False Then
-                        If words(i) = "" Then
-                            row(i) = 0
-                        Else
-                            row(i) = CSng(words(i))
-                        End If
+                Dim s As String = sr.ReadLine
+                For Each columnName As String In s.Split(",")
+                    Dim n As New DataColumn
+                    n.ColumnName = columnName
+                    If asText Then
+                        n.DataType = GetType(String)
                     Else
-                        row(i) = words(i)
+                        n.DataType = GetType(Single)
                     End If
-
+                    dt.Columns.Add(n)
                 Next
-                dt.Rows.Add(row)
                 s = sr.ReadLine
-            Loop
+                Do Until IsNothing(s)
+                    Dim row As DataRow = dt.NewRow
+                    words = s.Split(",")
+                    For i As Integer = 0 To dt.Columns.Count - 1
+                        If asText = False Then
+                            If words(i) = "" Then
+                                row(i) = 0
+                            Else
+                                row(i) = CSng(words(i))
+                            End If
+                        Else
+                            row(i) = words(i)
+                        End If
+
+                    Next
+                    dt.Rows.Add(row)
+                    s = sr.ReadLine
+                Loop
             End Using
             Return dt
         Else

@@ -334,7 +334,6 @@ Partial Public Class ArkScenariosManager
             .MappingName = "GEODSS_Ark_Scenarios_Canals"
             With .GridColumnStyles
                 Dim TextCol As New DataGridTextBoxColumn
-                TextCol = New DataGridTextBoxColumn
                 TextCol.MappingName = "CanalName"
                 TextCol.HeaderText = "Canal Name"
                 TextCol.Width = 75
@@ -383,7 +382,6 @@ Partial Public Class ArkScenariosManager
             .MappingName = "GEODSS_Ark_Scenarios_BAreas"
             With .GridColumnStyles
                 Dim TextCol As New DataGridTextBoxColumn
-                TextCol = New DataGridTextBoxColumn
                 TextCol.MappingName = "AreaID"
                 TextCol.HeaderText = "AreaID"
                 TextCol.Width = 35
