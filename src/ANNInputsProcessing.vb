@@ -217,9 +217,9 @@ Public Class ANNInputsProcessing
                 precPrefix = m_DataManagement.TextBoxRasterPrestring.Text
                 ' The two texts are joined with no separator, so OutPath must end with a path
                 ' separator.
-                Dim BFielPrecipDBFileName As String = m_DataManagement.OutPath.Text & m_DataManagement.TextBoxPrecipitationDatabase.Text
-                m_DBPrec = New MyDBUtils(BFielPrecipDBFileName, False)
-                ANNInputsInfo = ANNInputsInfo & "  Using : " & BFielPrecipDBFileName & vbCrLf
+                Dim BFieldPrecipDBFileName As String = m_DataManagement.OutPath.Text & m_DataManagement.TextBoxPrecipitationDatabase.Text
+                m_DBPrec = New MyDBUtils(BFieldPrecipDBFileName, False)
+                ANNInputsInfo = ANNInputsInfo & "  Using : " & BFieldPrecipDBFileName & vbCrLf
 
                 ' This runs only after every check, so on failure no active set is chosen.
                 If initializeFAILED Then Return
@@ -409,44 +409,44 @@ Public Class ANNInputsProcessing
 
     ''' <summary>
     ''' Tags each well with the BufferID of the buffer polygon containing it, in the field BufferID
-    ''' plus sufix. The field is a 15-character string and is created if missing. Where buffers
+    ''' plus suffix. The field is a 15-character string and is created if missing. Where buffers
     ''' overlap, the buffer visited last wins.
     ''' </summary>
-    Public Sub AssignBufferIDToLayer(ByVal WellsDBName As String, ByVal pWellsTableName As String, ByVal sufix As String, Optional ByVal m_Progressbar As ProgressBar = Nothing)
+    Public Sub AssignBufferIDToLayer(ByVal WellsDBName As String, ByVal pWellsTableName As String, ByVal suffix As String, Optional ByVal m_Progressbar As ProgressBar = Nothing)
         Dim m_dbutilities As dbutilities = New dbutilities
         Dim wWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = dbutilities.OpenAccessDatabase(WellsDBName)
         Dim m_pointLayer As IFeatureClass = wWorkspace.OpenFeatureClass(pWellsTableName)
-        Dim bufferID_fieldIndex As Integer = m_pointLayer.FindField("BufferID" & sufix)
+        Dim bufferID_fieldIndex As Integer = m_pointLayer.FindField("BufferID" & suffix)
         If bufferID_fieldIndex = -1 Then
-            dbutilities.AddField(m_pointLayer, "BufferID" & sufix, True, esriFieldType.esriFieldTypeString, 15)
-            bufferID_fieldIndex = m_pointLayer.FindField("BufferID" & sufix)
+            dbutilities.AddField(m_pointLayer, "BufferID" & suffix, True, esriFieldType.esriFieldTypeString, 15)
+            bufferID_fieldIndex = m_pointLayer.FindField("BufferID" & suffix)
             'Add field
         Else
             'Clean fields from previous values
-            ClearFCField(m_dbPumping, pWellsTableName, "BufferID" & sufix)
+            ClearFCField(m_dbPumping, pWellsTableName, "BufferID" & suffix)
         End If
         'Open the buffers layers to get the buffer Id
         Dim m_bufferWsp As IFeatureWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
-        Dim bufferID_in_bufferTable As IFeatureClass = m_bufferWsp.OpenFeatureClass(buffersTableName)
-        Dim bufferIDInBufferFieldIndex = bufferID_in_bufferTable.FindField("BufferID")
+        Dim buffersFeatureClass As IFeatureClass = m_bufferWsp.OpenFeatureClass(buffersTableName)
+        Dim bufferIDInBufferFieldIndex = buffersFeatureClass.FindField("BufferID")
         If bufferIDInBufferFieldIndex = -1 Then
-            Throw New Exception("BufferID field not found in " & bufferID_in_bufferTable.AliasName)
+            Throw New Exception("BufferID field not found in " & buffersFeatureClass.AliasName)
         End If
         ' These are non-recycling cursors, so each fetched feature is its own object when Store
         ' writes it back.
-        Dim bufferCursor As IFeatureCursor = bufferID_in_bufferTable.Search(Nothing, False)
-        Dim bufferent As IFeature = bufferCursor.NextFeature
+        Dim bufferCursor As IFeatureCursor = buffersFeatureClass.Search(Nothing, False)
+        Dim bufferFeature As IFeature = bufferCursor.NextFeature
         If Not m_Progressbar Is Nothing Then
             ' The extra step keeps Maximum above zero when the buffer layer is empty.
-            m_Progressbar.Maximum = bufferID_in_bufferTable.FeatureCount(Nothing) + 1
+            m_Progressbar.Maximum = buffersFeatureClass.FeatureCount(Nothing) + 1
             m_Progressbar.Value = 0
         End If
-        Do While Not bufferent Is Nothing
+        Do While Not bufferFeature Is Nothing
             'we are searching for the wells int he area of a buffer then Add BufferID to pumping wells table.
             Dim searchGeometryBag As IGeometryCollection = New GeometryBag
 
             Dim bufferGeom As IGeometry =
-             bufferent.Shape
+             bufferFeature.Shape
             searchGeometryBag.AddGeometry(bufferGeom, Type.Missing, Type.Missing)
 
             'Get all points in buffers
@@ -455,21 +455,21 @@ Public Class ANNInputsProcessing
                 spatFilt.Geometry = searchGeometryBag
                 spatFilt.GeometryField = m_pointLayer.ShapeFieldName
                 spatFilt.SpatialRel = esriSpatialRelEnum.esriSpatialRelContains
-                Dim pump As IFeatureCursor = m_pointLayer.Search(spatFilt, False)
+                Dim wellCursor As IFeatureCursor = m_pointLayer.Search(spatFilt, False)
                 'search equal attributes from tributary processed cells and save them
 
-                Dim cont As IFeature = pump.NextFeature
-                Do While Not cont Is Nothing
-                    cont.Value(bufferID_fieldIndex) = bufferent.Value(bufferIDInBufferFieldIndex)
-                    cont.Store()
-                    cont = pump.NextFeature
+                Dim well As IFeature = wellCursor.NextFeature
+                Do While Not well Is Nothing
+                    well.Value(bufferID_fieldIndex) = bufferFeature.Value(bufferIDInBufferFieldIndex)
+                    well.Store()
+                    well = wellCursor.NextFeature
 
                 Loop
                 ' Releasing the cursors frees their hold on the geodatabase before the next search
                 ' or a later edit of the same tables.
-                If System.Runtime.InteropServices.Marshal.IsComObject(pump) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pump)
+                If System.Runtime.InteropServices.Marshal.IsComObject(wellCursor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(wellCursor)
             End If
-            bufferent = bufferCursor.NextFeature
+            bufferFeature = bufferCursor.NextFeature
             If Not m_Progressbar Is Nothing Then
                 m_Progressbar.Increment(1)
             End If
@@ -547,11 +547,11 @@ Public Class ANNInputsProcessing
         Try
             tblRowsFieldBuff = BAveSeepFromCanals.Select("BufferID = '" & BufferID & "'")
             Dim rowCounter As Integer = 0
-            Dim retLenght As Single
+            Dim retLength As Single
             ' Declared Integer, so MOD_Output is rounded to a whole number here, with halves going
             ' to the even number.
             Dim m_demand As Integer
-            Dim demand_seepRed As Single
+            Dim demand_adjSeep As Single
             Dim temp_seep As Single = 0
             If tblRowsFieldBuff.Length > 0 Then
                 For Each rowFieldBuff As DataRow In tblRowsFieldBuff
@@ -560,14 +560,14 @@ Public Class ANNInputsProcessing
                         If DemandRow.Length = 1 Then
 
                             m_demand = DemandRow(0)("MOD_Output")
-                            demand_seepRed = DemandRow(0)("MOD_AdjSeep")
+                            demand_adjSeep = DemandRow(0)("MOD_AdjSeep")
                             ave_Seep(1) += DemandRow(0)("MOD_SeepRed") 'Load reduction
                             Dim lenRow() As DataRow = TotalCanalLengthTable.Select("DemandID = " & rowFieldBuff("DemandID"))
                             ' This is the buffer's share of the demand's total canal length.
                             ' Example: 2 km of an 8 km total gives 0.25, and with output 200 and
                             ' MOD_AdjSeep 0.1 the seepage term is 200 * 0.1 * 0.25 = 5.
-                            retLenght = rowFieldBuff("BLength") / lenRow(0)("Total_Length")
-                            temp_seep += m_demand * demand_seepRed * retLenght
+                            retLength = rowFieldBuff("BLength") / lenRow(0)("Total_Length")
+                            temp_seep += m_demand * demand_adjSeep * retLength
 
                             rowCounter += 1
                         Else
@@ -602,28 +602,28 @@ Public Class ANNInputsProcessing
             ' Declared Integer, so MOD_Output is rounded to a whole number on assignment, with
             ' halves going to the even number.
             Dim m_demand As Integer
-            Dim demand_seepRed As Single
+            Dim demand_adjSeep As Single
             Dim temp_rech As Single = 0
             If tblRowsFieldBuff.Length > 0 Then
                 For Each rowFieldBuff As DataRow In tblRowsFieldBuff
                     If Not IsDBNull(rowFieldBuff("DemandID")) Then
                         'Changed to 1 demand
-                        Dim DemandRowVB() As DataRow = m_DemandsDataModelTable.Select("HydroID = " & rowFieldBuff("DemandID"))
-                        If DemandRowVB.Length = 1 Then
-                            m_demand = DemandRowVB(0)("MOD_Output")
-                            demand_seepRed = DemandRowVB(0)("MOD_AdjSeep")
-                            ave_Rech(1) += DemandRowVB(0)("MOD_RechRed")
+                        Dim DemandRow() As DataRow = m_DemandsDataModelTable.Select("HydroID = " & rowFieldBuff("DemandID"))
+                        If DemandRow.Length = 1 Then
+                            m_demand = DemandRow(0)("MOD_Output")
+                            demand_adjSeep = DemandRow(0)("MOD_AdjSeep")
+                            ave_Rech(1) += DemandRow(0)("MOD_RechRed")
 
                             Dim TotareaRow() As DataRow = TotalIrriAreasTable.Select("DemandID = " & rowFieldBuff("DemandID"))
                             ' The factor is L(1 - s) / (1 - s * L), with L = leachingF and s =
                             ' MOD_SeepRed. Example: L = 0.2 and s = 0.5 give 0.2 * 0.5 / (1 -
                             ' 0.1), about 0.111.
-                            retArea = leachingF * (1 - DemandRowVB(0)("MOD_SeepRed")) / (1 - DemandRowVB(0)("MOD_SeepRed") * leachingF)
+                            retArea = leachingF * (1 - DemandRow(0)("MOD_SeepRed")) / (1 - DemandRow(0)("MOD_SeepRed") * leachingF)
                             ' The factor is scaled by the demand output, by the part not lost to
                             ' canal seepage (1 - MOD_AdjSeep), and by this buffer's share of the
                             ' demand's irrigated area. Example: 0.111 * 100 * 0.9 * (30 / 120) is
                             ' about 2.5.
-                            temp_rech += retArea * m_demand * (1 - demand_seepRed) * (rowFieldBuff("Tot_Area")) / TotareaRow(0)("Total_Area")
+                            temp_rech += retArea * m_demand * (1 - demand_adjSeep) * (rowFieldBuff("Tot_Area")) / TotareaRow(0)("Total_Area")
                             rowCounter += 1
                         Else
                             MessageBox.Show("Unexpected number of rows retuned for HydroID: " & rowFieldBuff("DemandID"))

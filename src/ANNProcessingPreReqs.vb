@@ -36,7 +36,7 @@ Public Class ANNProcessingPreReqs
 
     Public initializeFAILED As Boolean
     Dim BuffersDatabase As String
-    Public Sub New(ByVal m_scenarios As ArkScenariosManager, ByVal m_datamanagement As DataManagement, ByVal m_app As IApplication, Optional ByVal temBuffDB As String = "")
+    Public Sub New(ByVal m_scenarios As ArkScenariosManager, ByVal m_datamanagement As DataManagement, ByVal m_app As IApplication, Optional ByVal tempBuffDB As String = "")
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
@@ -45,9 +45,9 @@ Public Class ANNProcessingPreReqs
 
         Me.m_scenarios = m_scenarios
 
-        ' An empty temBuffDB falls back to the data management's buffers database.
-        If Not temBuffDB = "" Then
-            BuffersDatabase = temBuffDB
+        ' An empty tempBuffDB falls back to the data management's buffers database.
+        If Not tempBuffDB = "" Then
+            BuffersDatabase = tempBuffDB
         Else
             BuffersDatabase = m_datamanagement.BuffersDatabase
         End If
@@ -57,11 +57,11 @@ Public Class ANNProcessingPreReqs
             Try
                 ' Any error from removing the handler is ignored, because the handler is attached
                 ' again to the new instance below.
-                RemoveHandler m_ANNInputsProcessing.message, AddressOf m_message
+                RemoveHandler m_ANNInputsProcessing.message, AddressOf OnMessage
             Catch ex As Exception
             End Try
             m_ANNInputsProcessing = New ANNInputsProcessing(m_datamanagement, False, "")
-            AddHandler m_ANNInputsProcessing.message, AddressOf m_message
+            AddHandler m_ANNInputsProcessing.message, AddressOf OnMessage
             Me.initializeFAILED = m_ANNInputsProcessing.initializeFAILED
         Else
             Me.initializeFAILED = True
@@ -80,7 +80,7 @@ Public Class ANNProcessingPreReqs
     End Sub
 
 
-    Private Sub m_message(ByVal m_Msg As String)
+    Private Sub OnMessage(ByVal m_Msg As String)
         RaiseEvent message(m_Msg)
     End Sub
 
@@ -243,23 +243,23 @@ Public Class ANNProcessingPreReqs
                 myspatialfilter.GeometryField = m_pFClass.ShapeFieldName
                 myspatialfilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
                 Dim myfilteredCursor As IFeatureCursor = m_pFClass.Search(myspatialfilter, False)
-                Dim myStreamGaugefeat As IFeature
-                myStreamGaugefeat = myfilteredCursor.NextFeature
+                Dim myNodeFeat As IFeature
+                myNodeFeat = myfilteredCursor.NextFeature
 
-                Do While Not myStreamGaugefeat Is Nothing
+                Do While Not myNodeFeat Is Nothing
                     ' BufferIDFieldIndex indexes the node class and IDFieldIndex the buffer class.
                     ' They are not interchangeable.
-                    myStreamGaugefeat.Value(BufferIDFieldIndex) = m_pFeat.Value(IDFieldIndex)
-                    myStreamGaugefeat.Store()
+                    myNodeFeat.Value(BufferIDFieldIndex) = m_pFeat.Value(IDFieldIndex)
+                    myNodeFeat.Store()
                     Dim m_myRowstoUpdate() As DataRow
                     ' OIDs repeat between feature classes, so a sync row is matched on ClassID and
                     ' OID together, e.g. "ClassID = 12 AND OID = 5".
-                    m_myRowstoUpdate = m_GISMODSIMSyncTable.Select("ClassID = " & m_pFClass.FeatureClassID & " AND OID = " & myStreamGaugefeat.OID)
+                    m_myRowstoUpdate = m_GISMODSIMSyncTable.Select("ClassID = " & m_pFClass.FeatureClassID & " AND OID = " & myNodeFeat.OID)
                     Dim myRowtoUpdate As DataRow
                     For Each myRowtoUpdate In m_myRowstoUpdate
                         myRowtoUpdate("BufferID") = m_pFeat.Value(IDFieldIndex)
                     Next
-                    myStreamGaugefeat = myfilteredCursor.NextFeature
+                    myNodeFeat = myfilteredCursor.NextFeature
 
                 Loop
                 ' The filtered cursor is released on every buffer so cursors do not pile up over

@@ -46,8 +46,8 @@ Public Class ANNSimulDataset
 
             Dim catalog As Catalog = New ADOX.Catalog
             Try
-                Dim query As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Me.DBFullPath & ";"
-                catalog.Create(query)
+                Dim connectionString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Me.DBFullPath & ";"
+                catalog.Create(connectionString)
                 ok = True
             Catch ex As COMException
                 ok = False

@@ -25,7 +25,7 @@ Partial Class DataManagement
         Me.OutPath = New System.Windows.Forms.TextBox
         Me.Label9 = New System.Windows.Forms.Label
         Me.TextBoxBuffersDatabase = New System.Windows.Forms.TextBox
-        Me.Button3 = New System.Windows.Forms.Button
+        Me.ButtonBrowseBuffersDatabase = New System.Windows.Forms.Button
         Me.Label33 = New System.Windows.Forms.Label
         Me.TabControl1 = New System.Windows.Forms.TabControl
         Me.TabPageANNInputs = New System.Windows.Forms.TabPage
@@ -77,7 +77,7 @@ Partial Class DataManagement
         Me.CalcTotIrrigArea = New System.Windows.Forms.Button
         Me.IfIrrigatedfields = New System.Windows.Forms.Label
         Me.LabelIfCanalsMap = New System.Windows.Forms.Label
-        Me.Button1 = New System.Windows.Forms.Button
+        Me.ButtonDone = New System.Windows.Forms.Button
         Me.GroupBox3.SuspendLayout()
         Me.TabControl1.SuspendLayout()
         Me.TabPageANNInputs.SuspendLayout()
@@ -94,7 +94,7 @@ Partial Class DataManagement
         Me.GroupBox3.Controls.Add(Me.OutPath)
         Me.GroupBox3.Controls.Add(Me.Label9)
         Me.GroupBox3.Controls.Add(Me.TextBoxBuffersDatabase)
-        Me.GroupBox3.Controls.Add(Me.Button3)
+        Me.GroupBox3.Controls.Add(Me.ButtonBrowseBuffersDatabase)
         Me.GroupBox3.Controls.Add(Me.Label33)
         Me.GroupBox3.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.GroupBox3.Location = New System.Drawing.Point(8, 16)
@@ -136,13 +136,13 @@ Partial Class DataManagement
         Me.TextBoxBuffersDatabase.TabIndex = 15
         Me.TextBoxBuffersDatabase.Text = "buffers.mdb"
         '
-        'Button3
+        'ButtonBrowseBuffersDatabase
         '
-        Me.Button3.Location = New System.Drawing.Point(104, 56)
-        Me.Button3.Name = "Button3"
-        Me.Button3.Size = New System.Drawing.Size(75, 16)
-        Me.Button3.TabIndex = 9
-        Me.Button3.Text = "Browse..."
+        Me.ButtonBrowseBuffersDatabase.Location = New System.Drawing.Point(104, 56)
+        Me.ButtonBrowseBuffersDatabase.Name = "ButtonBrowseBuffersDatabase"
+        Me.ButtonBrowseBuffersDatabase.Size = New System.Drawing.Size(75, 16)
+        Me.ButtonBrowseBuffersDatabase.TabIndex = 9
+        Me.ButtonBrowseBuffersDatabase.Text = "Browse..."
         '
         'Label33
         '
@@ -609,18 +609,18 @@ Partial Class DataManagement
         Me.LabelIfCanalsMap.TabIndex = 4
         Me.LabelIfCanalsMap.Text = "Select irrigated fields map to process..."
         '
-        'Button1
+        'ButtonDone
         '
-        Me.Button1.Location = New System.Drawing.Point(240, 464)
-        Me.Button1.Name = "Button1"
-        Me.Button1.TabIndex = 70
-        Me.Button1.Text = "Done"
+        Me.ButtonDone.Location = New System.Drawing.Point(240, 464)
+        Me.ButtonDone.Name = "ButtonDone"
+        Me.ButtonDone.TabIndex = 70
+        Me.ButtonDone.Text = "Done"
         '
         'DataManagement
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(368, 630)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.ButtonDone)
         Me.Controls.Add(Me.TabControl1)
         Me.Controls.Add(Me.GroupBox3)
         Me.Name = "DataManagement"
@@ -641,7 +641,7 @@ Partial Class DataManagement
     Friend WithEvents OutPath As System.Windows.Forms.TextBox
     Friend WithEvents Label9 As System.Windows.Forms.Label
     Friend WithEvents TextBoxBuffersDatabase As System.Windows.Forms.TextBox
-    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseBuffersDatabase As System.Windows.Forms.Button
     Friend WithEvents Label33 As System.Windows.Forms.Label
     Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
     Friend WithEvents TabPageANNInputs As System.Windows.Forms.TabPage
@@ -693,5 +693,5 @@ Partial Class DataManagement
     Friend WithEvents CalcTotIrrigArea As System.Windows.Forms.Button
     Friend WithEvents IfIrrigatedfields As System.Windows.Forms.Label
     Friend WithEvents LabelIfCanalsMap As System.Windows.Forms.Label
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents ButtonDone As System.Windows.Forms.Button
 End Class

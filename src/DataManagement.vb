@@ -59,14 +59,14 @@ Public Class DataManagement
         End If
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+    Private Sub ButtonBrowseBuffersDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonBrowseBuffersDatabase.Click
         Dim fileDialog As New System.Windows.Forms.OpenFileDialog With {.Filter = "Personal Geodatabase (*.mdb)|*.mdb"}
         If fileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             TextBoxBuffersDatabase.Text = IO.Path.GetFileName(fileDialog.FileName)
         End If
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub ButtonDone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDone.Click
         Me.Close()
     End Sub
 

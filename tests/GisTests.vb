@@ -225,7 +225,7 @@ Public Class GisTests
         Dim folder As String = TestFiles.NewFolder()
         settings.Show()
         Dialogs.Answering(Sub() Program.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "ButtonBrowseWorkingDir").PerformClick(), handler:=Function(f) Dialogs.ChooseFolder(f, dir))
-        Dialogs.Answering(Sub() Program.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "Button3").PerformClick(), handler:=Function(f) Dialogs.ChooseFile(f, Path.Combine(dir, "buffers.mdb")))
+        Dialogs.Answering(Sub() Program.AllControls(settings).OfType(Of Button)().Single(Function(b) b.Name = "ButtonBrowseBuffersDatabase").PerformClick(), handler:=Function(f) Dialogs.ChooseFile(f, Path.Combine(dir, "buffers.mdb")))
         Assert.Equal(Path.Combine(dir, "buffers.mdb"), settings.BuffersDatabase)
         Assert.Equal(project, settings.GetDBNameForLayer("IrrigatedFields"))
         Assert.Equal("PumpingWells", settings.GetDBTableNameForLayer("PumpingWells"))
