@@ -413,7 +413,6 @@ Public Class ANNInputsProcessing
     ''' overlap, the buffer visited last wins.
     ''' </summary>
     Public Sub AssignBufferIDToLayer(ByVal WellsDBName As String, ByVal pWellsTableName As String, ByVal suffix As String, Optional ByVal m_Progressbar As ProgressBar = Nothing)
-        Dim m_dbutilities As dbutilities = New dbutilities
         Dim wWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = dbutilities.OpenAccessDatabase(WellsDBName)
         Dim m_pointLayer As IFeatureClass = wWorkspace.OpenFeatureClass(pWellsTableName)
         Dim bufferID_fieldIndex As Integer = m_pointLayer.FindField("BufferID" & suffix)
@@ -494,7 +493,6 @@ Public Class ANNInputsProcessing
     ''' </summary>
     Public Function AveDiversionPerArea(ByVal BufferID As String, ByVal m_DemandsDataModelTable As DataTable) As Single
         Dim ave_DiverPerArea As Single
-        Dim counter As Boolean = False
         'try to get a table only for that buffer
         Dim tblRowsFieldBuff() As DataRow
         Try
@@ -539,7 +537,6 @@ Public Class ANNInputsProcessing
     ''' </summary>
     Public Function AveSeepPerRetArea(ByVal BufferID As String, ByVal m_DemandsDataModelTable As DataTable) As Single()
         Dim ave_Seep(2) As Single
-        Dim counter As Boolean = False
         'try to get a table only for that buffer
 
         Dim tblRowsFieldBuff() As DataRow
@@ -592,7 +589,6 @@ Public Class ANNInputsProcessing
     ''' </summary>
     Public Function AveRechPerRetArea(ByVal BufferID As String, ByVal m_DemandsDataModelTable As DataTable, ByVal leachingF As Single) As Single()
         Dim ave_Rech(2) As Single
-        Dim counter As Boolean = False
         'try to get a table only for that buffer
         Dim tblRowsFieldBuff() As DataRow
         Try
@@ -722,14 +718,12 @@ Public Class ANNInputsProcessing
         End If
 
         Dim BFieldsLayer As ESRI.ArcGIS.Carto.ILayer = GISUtilities.GetLayer(m_app, m_DataManagement.ComboBoxBFields.Text, False)
-        Dim pBFieldsFeatLayer As IFeatureLayer = New ESRI.ArcGIS.Carto.FeatureLayer
-        pBFieldsFeatLayer = BFieldsLayer
-        Dim m_workspaceFact As IFeatureWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
-        Dim m_DBWorkspace As IWorkspace = m_workspaceFact
+        Dim pBFieldsFeatLayer As IFeatureLayer = BFieldsLayer
+        Dim m_DBWorkspace As IWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
         If dbutilities.DataSetExist(m_DBWorkspace, OutLayerName) Then
             dbutilities.DeleteDataSet(m_DBWorkspace, OutLayerName)
         End If
-        Dim m_FClass As IFeatureClass = GISUtilities.SetCatchmentID(pBuffFeatLayer, pBFieldsFeatLayer, OutLayerName, m_DBWorkspace, m_app)
+        GISUtilities.SetCatchmentID(pBuffFeatLayer, pBFieldsFeatLayer, OutLayerName, m_DBWorkspace, m_app)
 
         BFieldsTable_All = GetIrrigFieldsTable(OutLayerName)
 
@@ -774,14 +768,12 @@ Public Class ANNInputsProcessing
     ''' </summary>
     Public Function RecalculateBCanals(ByVal pBuffFeatLayer As IFeatureLayer, ByVal m_app As ESRI.ArcGIS.Framework.IApplication, ByVal m_DataManagement As DataManagement, ByVal OutLayerName As String)
         Dim BcanalLayer As ESRI.ArcGIS.Carto.ILayer = GISUtilities.GetLayer(m_app, m_DataManagement.ComboBoxCanals.Text, False)
-        Dim pBCanalsFeatLayer As IFeatureLayer = New ESRI.ArcGIS.Carto.FeatureLayer
-        pBCanalsFeatLayer = BcanalLayer
-        Dim m_workspaceFact As IFeatureWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
-        Dim m_DBWorkspace As IWorkspace = m_workspaceFact
+        Dim pBCanalsFeatLayer As IFeatureLayer = BcanalLayer
+        Dim m_DBWorkspace As IWorkspace = dbutilities.OpenAccessDatabase(BuffersDatabase)
         '****************************
         '** Intersecting Canals To Buffers - Create buffer layer
         ModsimModel.Model.FireOnMessageGlobal("Intesecting Canal layer and Area-buffers...")
-        Dim m_FClass As IFeatureClass = GISUtilities.SetCatchmentID(pBuffFeatLayer, pBCanalsFeatLayer, OutLayerName, m_DBWorkspace, m_app)
+        GISUtilities.SetCatchmentID(pBuffFeatLayer, pBCanalsFeatLayer, OutLayerName, m_DBWorkspace, m_app)
         '*****************************
         BCanalLengthTable_All = GetCanalsTable(OutLayerName)
     End Function
@@ -898,7 +890,6 @@ Public Class ANNInputsProcessing
     Public Shared Sub PopulateDBFromCSV(ByVal ANNOutputDatabase As String, ByVal OutTableName As String)
         Dim ExportDirectory As String = Path.GetDirectoryName(ANNOutputDatabase) & "\"
 
-        Dim starTime As DateTime = DateTime.Now
         Dim conn As New OleDbConnection()
         conn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data source=" & ANNOutputDatabase
         conn.Open()
@@ -911,7 +902,7 @@ Public Class ANNInputsProcessing
         " 'text;database=" & ExportDirectory + ";FMT=Delimited;HDR=Yes'"
         myCommand.CommandText = commandString
         Try
-            Dim numberOfRowsAffected As Integer = myCommand.ExecuteNonQuery
+            myCommand.ExecuteNonQuery()
 
         Catch exc As Exception
             ModsimModel.Model.FireOnErrorGlobal("FAILED TO LOAD CSV FILES" & OutTableName & "- OUTPUT NOT LOADED !!!!")

@@ -103,7 +103,6 @@ Public Class ANNProcessingPreReqs
             Dim myMODSIMGISNodesFL As IFeatureLayer
             Dim myMODSIMDB As New MyDBUtils(m_scenarios.dBName, False)
             Dim sql As String
-            Dim myWorkspace As IWorkspace
 
             ' Every node's BufferID is cleared first, so a node that lies in no buffer ends up
             ' NULL instead of keeping an earlier ID.
@@ -115,9 +114,7 @@ Public Class ANNProcessingPreReqs
             ' BufferIDs and are filled in by AssignAndSyncRegionID.
             m_GISMODSIMSyncTable = myMODSIMDB.GetTableFromDB("SELECT * FROM " & "MODSIM_SYNC_Network_NODE ", "MODSIM_SYNC_Network_NODE", False)
 
-            Dim bufferIDsWorkspace As IFeatureWorkspace = dbutilities.OpenAccessDatabase(m_scenarios.dBName)
-            myWorkspace = CType(bufferIDsWorkspace, IWorkspace)
-            mywEdit = CType(myWorkspace, IWorkspaceEdit)
+            mywEdit = CType(dbutilities.OpenAccessDatabase(m_scenarios.dBName), IWorkspaceEdit)
             ' All Store calls on the node layers happen inside this edit session, which is saved
             ' by StopEditing(True).
             mywEdit.StartEditing(False)
@@ -164,7 +161,7 @@ Public Class ANNProcessingPreReqs
             ' On error the edit session is discarded, the checkbox is not set and preReqsChanged is
             ' not raised.
             If Not mywEdit Is Nothing AndAlso mywEdit.IsBeingEdited Then mywEdit.StopEditing(False)
-            MessageBox.Show(ex.Message.ToString & vbCrLf & ex.StackTrace.ToString)
+            MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace)
 
         End Try
 
@@ -207,7 +204,7 @@ Public Class ANNProcessingPreReqs
             BufferIDFieldIndex = m_pFClass.FindField("BufferID")
         Else
             Dim sql As String
-            Dim mydb As Object = New MyDBUtils(m_scenarios.dBName, False)
+            Dim mydb As New MyDBUtils(m_scenarios.dBName, False)
             ' The alias name is used as the table name in the scenario database.
             sql = "UPDATE " & m_pFClass.AliasName & " SET " & m_pFClass.AliasName & ".BufferID = NULL;"
             mydb.ExecuteQuery(sql)

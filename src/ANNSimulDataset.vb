@@ -75,7 +75,6 @@ Public Class ANNSimulDataset
         RaiseEvent message("    Processing: " & Me.DBFullPath)
         RaiseEvent IniProgress(csvList.Length)
         Dim query, query2 As String
-        Dim recs As Integer
         Dim ANNfilter As String
         Dim tblName As String
         Dim ANNDataID As Integer
@@ -91,7 +90,7 @@ Public Class ANNSimulDataset
                 csvTable = " SELECT * INTO Temp_GEODSSANNDataSet" & _
                 " FROM [" & Path.GetFileNameWithoutExtension(csvList(i)) & "#CSV] IN ''  'text;database=" & Me.DBPath & ";FMT=Delimited;HDR=Yes'"
 
-                recs = myDataBase.ExecuteQuery(csvTable, False)
+                myDataBase.ExecuteQuery(csvTable, False)
 
                 query = "ALTER TABLE Temp_GEODSSANNDataSet"
                 query = query & " ADD DataID Integer;"
