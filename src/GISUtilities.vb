@@ -76,7 +76,7 @@ Public Class GISUtilities
         Dim pMap As IMap
         Dim pMaps As IMaps
         Dim i, k, m, nMaps As Long
-        Dim dblMsg As String
+        Dim sMsg As String
 
         pMxDoc = Application.Document
         pMaps = pMxDoc.Maps
@@ -113,9 +113,9 @@ Public Class GISUtilities
         ' Every match exits above, so reaching here means no layer matched. The result is Nothing,
         ' with a message unless silent is set.
         If (Not IsNothing(GetLayer)) Then Exit Function
-        dblMsg = "Layer: " & str & " not found in the active map.  Check the name"
+        sMsg = "Layer: " & str & " not found in the active map.  Check the name"
         If Not silent Then
-            MessageBox.Show(dblMsg)
+            MessageBox.Show(sMsg)
         End If
         Exit Function
 
@@ -387,12 +387,12 @@ ErrorHandler:
         ' A 4-pixel square converted to map units. At 2.5 map units per pixel the box is 10 units
         ' wide, reaching 5 units each side of the point. The same 10 units is the cutoff in
         ' GetClosestFeatureInCollection.
-        Dim sglFlashDist As Double = 4
+        Dim dblSearchDist As Double = 4
         ' pMap is passed where an IActiveView is expected. Option Strict Off resolves this at run
         ' time through the map object's IActiveView interface.
-        sglFlashDist = ConvertPixelsToMapUnits(pMap, sglFlashDist)
-        pEnv.Width = sglFlashDist
-        pEnv.Height = sglFlashDist
+        dblSearchDist = ConvertPixelsToMapUnits(pMap, dblSearchDist)
+        pEnv.Width = dblSearchDist
+        pEnv.Height = dblSearchDist
         pEnv.CenterAt(pSearchPt)
 
         Dim pUID As New UID
@@ -443,7 +443,7 @@ ErrorHandler:
             End If
             pLayer = pEnumLayer.Next
         Loop
-        GetClosestFeatureInCollection(sglFlashDist, pSelected, pSearchPt, pFeatureClosest)
+        GetClosestFeatureInCollection(dblSearchDist, pSelected, pSearchPt, pFeatureClosest)
 
     End Sub
     ''' <summary>

@@ -196,42 +196,42 @@ Public Class MyDBUtils
 
         Dim thisRecord As DataRow
         For Each thisRecord In m_table.Rows
-            Dim numcols As Integer = 0
+            Dim addedCols As Integer = 0
             ' The same command is reused for every row, so the previous row's parameters must be
             ' removed first.
             cmd.Parameters.Clear()
 
             Dim querystring As String = "INSERT INTO " & m_table.TableName & " ("
             Dim valString As String = ""
-            Dim numCols2 As Integer
-            For numCols2 = 0 To m_table.Columns.Count - 1
+            Dim colIndex As Integer
+            For colIndex = 0 To m_table.Columns.Count - 1
                 ' AutoIncrement columns are left out so the database assigns their values.
-                If Not m_table.Columns(numCols2).AutoIncrement Then
-                    If numcols > 0 Then
+                If Not m_table.Columns(colIndex).AutoIncrement Then
+                    If addedCols > 0 Then
                         querystring = querystring & ", "
                         valString = valString & ", "
                     End If
-                    querystring = querystring & " [" & m_table.Columns(numCols2).ColumnName & "]"
+                    querystring = querystring & " [" & m_table.Columns(colIndex).ColumnName & "]"
 
                     ' A null value is written as a literal NULL with no parameter. This keeps the
                     ' positional ? markers in step with the parameter list.
-                    If IsDBNull(thisRecord.Item(m_table.Columns(numCols2).ColumnName)) Then
+                    If IsDBNull(thisRecord.Item(m_table.Columns(colIndex).ColumnName)) Then
                         valString = valString & " NULL "
                     Else
-                        If m_table.Columns(numCols2).DataType.Name = "String" Then
+                        If m_table.Columns(colIndex).DataType.Name = "String" Then
                             valString = valString & " ? "
-                            cmd.Parameters.AddWithValue("?", thisRecord.Item(m_table.Columns(numCols2).ColumnName))
-                        ElseIf m_table.Columns(numCols2).DataType.Name = "DateTime" Then
+                            cmd.Parameters.AddWithValue("?", thisRecord.Item(m_table.Columns(colIndex).ColumnName))
+                        ElseIf m_table.Columns(colIndex).DataType.Name = "DateTime" Then
                             valString = valString & " ? "
                             ' DateTime values get OleDbType.Date explicitly instead of the type
                             ' AddWithValue would infer.
-                            cmd.Parameters.Add("?", OleDbType.Date).Value = thisRecord.Item(m_table.Columns(numCols2).ColumnName)
+                            cmd.Parameters.Add("?", OleDbType.Date).Value = thisRecord.Item(m_table.Columns(colIndex).ColumnName)
                         Else
                             valString = valString & " ? "
-                            cmd.Parameters.AddWithValue("?", thisRecord.Item(m_table.Columns(numCols2).ColumnName))
+                            cmd.Parameters.AddWithValue("?", thisRecord.Item(m_table.Columns(colIndex).ColumnName))
                         End If
                     End If
-                    numcols = numcols + 1
+                    addedCols = addedCols + 1
                 End If
             Next
 
@@ -336,11 +336,11 @@ Public Class MyDBUtils
         Dim DBTables As DataTable
         DBTables = conn.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
 
-        Dim m_table() As DataRow =
+        Dim matchingRows() As DataRow =
         DBTables.Select("TABLE_NAME = '" & Replace(tablename, "'", "''") & "'")
 
         CloseDBConnection()
-        If m_table.Length = 0 Then
+        If matchingRows.Length = 0 Then
             TableExist = False
         Else
             TableExist = True

@@ -134,7 +134,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         End Property
     End Class
 
-    ''' <summary>Folders of TINs. No job of this code makes a TIN, so none is ever found.</summary>
+    ''' <summary>Folders of TINs. Nothing in this code makes a TIN, so none is ever found.</summary>
     Public Class TinWorkspaceFactory
         Inherits FolderWorkspaceFactory
         Implements IWorkspace, ITinWorkspace
@@ -170,7 +170,7 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         End Property
     End Class
 
-    ''' <summary>ArcInfo coverages. No job of this code makes one, so none is ever found.</summary>
+    ''' <summary>ArcInfo coverages. Nothing in this code makes one, so none is ever found.</summary>
     Public Class ArcInfoWorkspaceFactory
         Implements IWorkspaceFactory
 

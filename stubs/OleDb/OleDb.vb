@@ -108,8 +108,8 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>Runs one statement; returns the rows it wrote.</summary>
         Public Function ExecuteNonQuery() As Integer
-            Using job As New JetSql(Connection, CommandText, Parameters.Items)
-                Return job.Execute()
+            Using statement As New JetSql(Connection, CommandText, Parameters.Items)
+                Return statement.Execute()
             End Using
         End Function
     End Class
@@ -121,8 +121,8 @@ Namespace Global.System.Data.OleDb
         Public Function Fill(ByVal dataSet As DataSet, ByVal tableName As String) As Integer
             Dim table As DataTable = dataSet.Tables(tableName)
             If table Is Nothing Then table = dataSet.Tables.Add(tableName)
-            Using job As New JetSql(SelectCommand.Connection, SelectCommand.CommandText, SelectCommand.Parameters.Items)
-                Return job.Fill(table)
+            Using statement As New JetSql(SelectCommand.Connection, SelectCommand.CommandText, SelectCommand.Parameters.Items)
+                Return statement.Fill(table)
             End Using
         End Function
     End Class
