@@ -26,7 +26,6 @@ Public Class GISUtilities
         Dim pMxDoc As IMxDocument
         Dim pMap As IMap
         Dim pLayer As ILayer
-        Dim pActiveView As IActiveView
         Dim pMaps As IMaps
 
         pFLayer = New FeatureLayerClass
@@ -44,7 +43,6 @@ Public Class GISUtilities
         ' after it without reporting.
         Try
             pFLayer.Cached = False
-            pFLayer.DataSourceType = Nothing
             pFLayer.DataSourceType = Nothing
             pFLayer.DisplayField = Nothing
             pFLayer.FeatureClass = Nothing
@@ -96,8 +94,7 @@ Public Class GISUtilities
                     Dim nLayers As Long = pCLayer.Count
                     For k = 0 To nLayers - 1
                         If (UCase(pCLayer.Layer(k).Name) = UCase(str)) Then
-                            Dim pLyr As ILayer = pCLayer.Layer(k)
-                            GetLayer = pLyr
+                            GetLayer = pCLayer.Layer(k)
                             Exit Function
                         End If
                     Next
@@ -155,10 +152,8 @@ ErrorHandler:
                     pCLayer = pLayer
                     Dim nLayers As Long = pCLayer.Count
                     For k = 0 To nLayers - 1
-                        Dim pRLyr As IRasterLayer
                         If (pCLayer.Layer(k).Name = str) Then
-                            pRLyr = pCLayer.Layer(k)
-                            GetRasterLayer = pRLyr
+                            GetRasterLayer = pCLayer.Layer(k)
                             Exit Function
                         End If
                     Next
@@ -536,23 +531,19 @@ ErrorHandler:
     Public Shared Function ConvertPixelsToMapUnits(ByVal pActiveView As IActiveView, ByVal pixelUnits As Double) As Double
 
         ' Uses a PixelUnits value to calculate the MapUnits equilvalent
-        Dim pRecDev As tagRECT
         Dim deviceRECT As tagRECT
         Dim pixelExtent As Integer
         Dim realWorldDisplayExtent As Double
         Dim sizeOfOnePixel As Double
-        Dim mapUnits As Double
 
-        pRecDev = pActiveView.ScreenDisplay.DisplayTransformation.DeviceFrame
-        deviceRECT = pRecDev
+        deviceRECT = pActiveView.ScreenDisplay.DisplayTransformation.DeviceFrame
 
         pixelExtent = deviceRECT.right - deviceRECT.left
 
         realWorldDisplayExtent = pActiveView.ScreenDisplay.DisplayTransformation.VisibleBounds.Width
         sizeOfOnePixel = realWorldDisplayExtent / pixelExtent
 
-        mapUnits = pixelUnits * sizeOfOnePixel
-        ConvertPixelsToMapUnits = mapUnits
+        ConvertPixelsToMapUnits = pixelUnits * sizeOfOnePixel
 
     End Function
     ''' <summary>

@@ -434,10 +434,6 @@ ErrHandler:
     End Function
 
     Public Function ResolveOutputFileName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String) As Boolean
-        Dim fso
-        Dim sTampName As String
-
-        fso = CreateObject("Scripting.FileSystemObject")
         ResolveOutputFileName = CanCreateFile(sInString, "FILE", sOutDir, sOutName, True)
     End Function
 
@@ -479,7 +475,6 @@ ErrHandler:
     Public Function ResolveOutputShapefileName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String) As Boolean
         Dim fso
         Dim sExt As String
-        Dim lRet As Long
 
         fso = CreateObject("Scripting.FileSystemObject")
 
@@ -494,8 +489,6 @@ ErrHandler:
     End Function
 
     Public Function ResolveOutputTinName(ByVal sInString As String, ByRef sOutDir As String, ByRef sOutName As String) As Boolean
-        Dim lRet As Long
-
         ResolveOutputTinName = CanCreateFile(sInString, "Tin", sOutDir, sOutName, True)
     End Function
 
@@ -512,7 +505,6 @@ ErrHandler:
         sOutCat = GetWorkspaceCategory(sInString)
 
         Dim sPar As String
-        Dim sRoot As String
 
         Select Case sOutCat
 
@@ -1117,7 +1109,6 @@ ErrHandler:
                                               ByVal FieldName As String, _
                                               ByVal Value As Object, Optional ByVal addGridID As Boolean = False)
         'THIS METHOD ADDS COMPONENTS TO A SHAPEFILE FEATURE ALONG WITH THEIR GRID_CODE VALUE
-        Dim i As Integer
         Dim j As Integer
         Dim pFBuf As IFeatureBuffer
         Dim pFCur As IFeatureCursor
@@ -1154,7 +1145,6 @@ ErrHandler:
                                                            ByVal Values As Collection)
         'THIS METHOD ADDS COMPONENTS TO A SHAPEFILE FEATURE ALONG WITH THEIR GRID_CODE VALUE
         'This has ALL the values (added in a collection)
-        Dim i As Integer
         Dim j As Integer
         Dim pFBuf As IFeatureBuffer
         Dim pFCur As IFeatureCursor
@@ -1179,7 +1169,6 @@ ErrHandler:
     Public Sub AddShapeToFeatureClass(ByVal ThePolyGeometry As ESRI.ArcGIS.Geometry.IGeometryCollection, _
                                               ByVal pFC As ESRI.ArcGIS.Geodatabase.IFeatureClass)
         'THIS METHOD ADDS COMPONENTS TO A SHAPEFILE FEATURE
-        Dim i As Integer
         Dim j As Integer
         Dim pFBuf As IFeatureBuffer
         Dim pFCur As IFeatureCursor
@@ -1581,8 +1570,7 @@ ErrHandler:
                        Optional ByRef ppCellSizeX As Double = 0, _
                        Optional ByRef ppCellSizeY As Double = 0) As Object
         On Error GoTo ErrHandler
-        Dim pRasterRaster As IRaster = pRaster
-        Dim pRasterBandCollection As IRasterBandCollection = pRasterRaster
+        Dim pRasterBandCollection As IRasterBandCollection = pRaster
         Dim pRasterBand As IRasterBand
         pRasterBand = pRasterBandCollection.Item(iRasterBand)
         Dim pRawPixels As IRawPixels = pRasterBand
@@ -1590,7 +1578,6 @@ ErrHandler:
         Dim pLowerLeft As IPnt
         Dim pPoint As IPnt
         Dim pPixelBlock As IPixelBlock
-        Dim obj As Object
         Dim nc As Double = pRasProps.Width
         Dim nr As Double = pRasProps.Height
         ppNumCols = nc
@@ -1607,8 +1594,7 @@ ErrHandler:
         pPoint.X = 0
         pPoint.Y = 0
         pRawPixels.Read(pPoint, pPixelBlock)
-        obj = pPixelBlock.SafeArray(0)
-        Return obj
+        Return pPixelBlock.SafeArray(0)
 ErrHandler:
         Debug.Assert(False)
         Debug.Write("ReadRasterPixels_ERR: " & Err.Description)
@@ -1692,7 +1678,6 @@ ErrHandler:
             If result = System.Windows.Forms.DialogResult.Yes Then
                 'delete table here
                 Dim table As ADOX.Table
-                table = New ADOX.Table
                 For Each table In cat.Tables
                     If UCase(table.Name) = UCase(tableNameToDel) Then
                         cat.Tables.Delete(table.Name)
