@@ -84,7 +84,7 @@ Public Class ANNInputsProcessing
     ''' initializeFAILED, so callers check initializeFAILED and errorMSG.
     ''' </summary>
     Public Sub New(ByVal m_DataManagement As DataManagement, Optional ByVal dataPrep As Boolean = False, Optional ByVal tempBuffPath As String = "")
-        Dim BuffFieldsDBName As String, BFieldsDBTableName As String, DBName As String, TableName As String
+        Dim BuffFieldsDBName As String, BFieldsDBTableName As String, DBName As String
         Try
 
             'If we want to generate inputs by polygon we need to compute formulas using variables extracted from all areas coded even i they are not modeled.
