@@ -402,7 +402,6 @@ Public Class MODFLOWUtil
         Dim TextLine As String
         Dim iostatus As Integer
         Dim temp As Integer
-        Dim my_n As Integer
         Dim FileStr As System.IO.FileStream
         Dim BR As IO.BinaryReader
         TextLine = Space(16)
@@ -452,13 +451,9 @@ Public Class MODFLOWUtil
         Dim FILE_NAME As Object
         Dim FILE_NUM As Integer
         Dim n As Integer
-        Dim Unity As Integer
         Dim TextLine As String
-        Dim iostatus As Integer
-        Dim SPRecord As String
         Dim Total As Integer
         Dim TempSum As Integer
-        Dim tmpDbl As Double
         Dim i As Integer, j As Integer
         Dim TempSingle As Single
         Dim Readed As Integer
@@ -586,12 +581,7 @@ Public Class MODFLOWUtil
     Public Sub MODFLOWRecharge()
         Dim lngnum As Integer
         Dim RechTestValues As Collection
-        Dim tmpsingle As Single
         Dim t_RechargeValues As Collection
-        Dim t_RechargeFile As Collection
-        Dim TextLine As String
-        Dim CellNo As Integer
-        Dim Entries As Integer
 
         t_RechargeValues = New Collection
         RechTestValues = New Collection
@@ -614,14 +604,11 @@ Public Class MODFLOWUtil
 
         Dim FileName As String
         Dim RecCol As Integer
-        Dim LayerRead As Integer
         Dim RecRow As Integer
         Dim FNum As Integer
         Dim textline As String
         Dim i As Integer
         Dim j As Integer
-        Dim temp As Double
-        Dim Value As Integer
         Dim val(2) As Integer
         Dim presente As Boolean
 
@@ -683,10 +670,6 @@ Public Class MODFLOWUtil
     ''' </summary>
     Public Function ReadFromFile(ByRef Handle As Integer) As String
         Dim char_Renamed As String
-        Dim strTempStr As String
-        Dim tempLong As Long
-        Dim tempSng As Single
-        Dim tempDbl As Double
         Dim commaindicator As Boolean
         ReadFromFile = ""
         commaindicator = False
@@ -741,23 +724,13 @@ Public Class MODFLOWUtil
         Dim flelen As Integer
         Dim J As Integer
         Dim i As Integer
-        Dim RechCol As Integer
-        Dim LayerRead As Integer
-        Dim RecRow As Integer
         Dim FNum As Integer
         Dim Counter As Integer
         Dim TextLine As String
         Dim tmpColl As Collection
         Dim TmpText As String
-        Dim tmpTest As Integer
-        Dim tempSng As Single
-        Dim NewNum As Integer
         Dim cellnum As Integer
-        Dim NCount As Integer
-        Dim LineLen As Integer
         Dim LineNum As Integer
-        Dim outarr() As String
-        Dim BlankArr As Boolean
         FileName = FileNameBase & ".RCH"
         If Ncol = 0 Or Kstps = 0 Then
             MsgBox("The number of Columns (Time Steps) is 0, read first the flows to obtain the Number of columns", MsgBoxStyle.Critical)
@@ -852,27 +825,17 @@ Public Class MODFLOWUtil
     ''' and MODFLOWRechargeWrite depends on that order.
     ''' </summary>
     Public Sub MODFLOWRechargeRead()
-        Dim my_n As Integer
         Dim FILE_NAME As String
         Dim tmpsingle As Object
-        Dim Unity As Integer
-        Dim TextLine As String
-        Dim iostatus As Integer
-        Dim tmpArrRch() As Integer
         Dim RchTarget As Integer
         Dim tmpcoll As Collection
-        Dim Row As Integer
-        Dim Col As Integer
         Dim ArrName As Integer
         Dim Val As Integer
         Dim i As Integer
         Dim j As Integer
-        Dim temp As Double
         Dim tempSng As Single
-        Dim FileStr As System.IO.FileStream
-        Dim BR As IO.BinaryReader
-        Dim FNum As Integer, tmpBuff() As Single
-        Dim LineLen As Integer, line As Integer, InarrDim As Integer, outstr As String
+        Dim FNum As Integer
+        Dim InarrDim As Integer, outstr As String
         Dim ModeConst As Boolean
         FILE_NAME = FileNameBase & ".RCH"
         RechargeFile = New Collection
@@ -968,28 +931,15 @@ Public Class MODFLOWUtil
     ''' TypeEtvdp &gt;= 0, one when inPEVT &gt;= 0, and one when inEXDP &gt; 0 and IRCALC is 2.
     ''' </summary>
     Public Sub MODFLOWETRead()
-        Dim my_n As Integer
         Dim FILE_NAME As String
         Dim tmpsingle As Object
-        Dim Unity As Integer
-        Dim TextLine As String
-        Dim iostatus As Integer
-        Dim tmpArrET() As Integer
-        Dim RchTarget As String
         Dim tmpcoll As Collection
-        Dim Row As Integer
-        Dim Col As Integer
-        Dim ArrName As Integer
-        Dim Val As Integer
         Dim i As Integer
         Dim j As Integer
-        Dim temp As Double
         Dim tempSng As Single
-        Dim FileStr As System.IO.FileStream
-        Dim BR As IO.BinaryReader
-        Dim FNum As Integer, tmpBuff() As Single, IRCALC As Integer, IRCALC2 As Integer, TypeArr() As Integer
-        Dim TypeEtvdp As Integer, XETVDP As Integer, inIrcalc As Integer, outstr As String
-        Dim ModeConst As Boolean, inPEVT As Integer, inEXDP As Integer, ExtDepth As Integer
+        Dim FNum As Integer, IRCALC As Integer, IRCALC2 As Integer
+        Dim TypeEtvdp As Integer, inIrcalc As Integer, outstr As String
+        Dim inPEVT As Integer, inEXDP As Integer
         FILE_NAME = FileNameBase & ".ET"
         ETValues = New Collection
 
@@ -1184,18 +1134,12 @@ ShellError:
     ''' reads.
     ''' </summary>
     Public Sub MODFLOWReadConcentrationDataBIN()
-        Dim FILE_NAME As String
-        Dim Unity As Integer
         Dim TextLine As String
-        Dim iostatus As Integer
-        Dim SPRecord As String
         Dim Total As Integer
         Dim TempSum As Long
-        Dim tmpDbl As Double
         Dim i As Integer, j As Integer
         Dim TempSingle As Single
         Dim Readed As Long
-        Dim temp As Long
         Dim Fsp As Integer
         Dim FileStr As System.IO.FileStream
         Dim BR As System.IO.BinaryReader
@@ -1285,7 +1229,6 @@ ShellError:
         ' The ReadLine method reads each line of text and stops when it reaches
         ' the terminating \n newline character.
         reader = New System.IO.StreamReader(FileNameBase & ".2dg")
-        Dim Word As String
         Dim words As String
         For i = 1 To 4
             StrLine = reader.ReadLine()
@@ -1333,8 +1276,6 @@ ShellError:
         ' The ReadLine method reads each line of text and stops when it reaches
         ' the terminating \n newline character.
         reader = New System.IO.StreamReader(FileNameBase & ".bas")
-        Dim Word As String
-        Dim words As String
         StrLine = reader.ReadLine()
         StrLine = reader.ReadLine()
 
@@ -1396,7 +1337,6 @@ ShellError:
     ''' each feature is matched by its own Cell value.
     ''' </summary>
     Public Sub SetInactiveCellsFlag(ByVal pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass)
-        Dim i As Integer
         Dim j As Integer
         Dim inactiveField As Integer
         Dim l As Integer
@@ -1682,22 +1622,17 @@ ShellError:
         Dim Arr3d() As Single
         Dim m As Integer
         Dim FILE_NAME As Object
-        Dim Unity As Integer
         Dim TextLine As String
-        Dim iostatus As Integer
-        Dim SPRecord As String
         Dim Total As Integer
         Dim TempSum As Integer
         Dim lastSp As Object
         Dim sp As Integer
         Dim TempSingle As Single
-        Dim Readed As Integer, Reader As IO.StreamReader
         Dim temp As Integer
         Dim FILE_NUM As Integer
         Dim FileStr As IO.FileStream
         Dim BR As IO.BinaryReader
         Dim FileSize As Object
-        Dim BufferLayerArray() As Single
         Dim row As Integer
         Dim col As Integer
         Dim layer As Integer

@@ -73,7 +73,7 @@ Public Class RasterUtilsClass
                     System.Windows.Forms.ProgressBar, ByRef NewRC As Boolean, _
                     Optional ByRef NewRows As Short = 0, Optional ByRef NewCols As Short = 0)
         'simply the file to this method and it sets all the necessary statistics
-        Dim j As Integer, numcolstosplit As Integer
+        Dim j As Integer
         Dim MyfileName As String
         Dim TRowValues() As Double
         Dim k As Integer
@@ -155,7 +155,7 @@ Public Class RasterUtilsClass
     Optional ByRef NewCols As Short = 0, _
     Optional ByVal ReadHeader As Boolean = True)
         'simply the file to this method and it sets all the necessary statistics
-        Dim j As Integer, numcolstosplit As Integer
+        Dim j As Integer
         Dim MyfileName As String
         Dim TRowValues() As Double
         Dim k As Integer
