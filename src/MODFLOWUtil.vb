@@ -669,19 +669,19 @@ Public Class MODFLOWUtil
     ''' which is consumed. Returns "" when the file ends while skipping.
     ''' </summary>
     Public Function ReadFromFile(ByRef Handle As Integer) As String
-        Dim char_Renamed As String
+        Dim character As String
         Dim commaindicator As Boolean
         ReadFromFile = ""
         commaindicator = False
         Do While commaindicator = False And Not EOF(Handle)
-            char_Renamed = InputString(Handle, 1)
-            If Is_Delimiter(char_Renamed) = False Then commaindicator = True
+            character = InputString(Handle, 1)
+            If Is_Delimiter(character) = False Then commaindicator = True
         Loop
         If Not EOF(Handle) Then
 
-            Do While Is_Delimiter(char_Renamed) = False And Not EOF(Handle)
-                ReadFromFile = ReadFromFile & char_Renamed
-                char_Renamed = InputString(Handle, 1)
+            Do While Is_Delimiter(character) = False And Not EOF(Handle)
+                ReadFromFile = ReadFromFile & character
+                character = InputString(Handle, 1)
             Loop
         End If
 
@@ -691,26 +691,26 @@ Public Class MODFLOWUtil
     ''' Any character other than an ASCII digit or letter, "-", "+", "." or "_" is a delimiter, so
     ''' spaces, tabs, commas and line breaks all separate tokens.
     ''' </summary>
-    Public Function Is_Delimiter(ByRef char_Renamed As String) As Boolean
+    Public Function Is_Delimiter(ByRef character As String) As Boolean
         'This function identifies if the strTempStr is a valid name character or
         'is a delimiter between valid characters
 
-        If IsNumeric(char_Renamed) Or _
-                char_Renamed = "a" Or char_Renamed = "b" Or char_Renamed = "c" Or char_Renamed = "d" Or _
-                char_Renamed = "e" Or char_Renamed = "f" Or char_Renamed = "g" Or char_Renamed = "h" Or _
-                char_Renamed = "i" Or char_Renamed = "j" Or char_Renamed = "k" Or char_Renamed = "l" Or _
-                char_Renamed = "m" Or char_Renamed = "n" Or char_Renamed = "o" Or char_Renamed = "p" Or _
-                char_Renamed = "q" Or char_Renamed = "r" Or char_Renamed = "s" Or char_Renamed = "t" Or _
-                char_Renamed = "u" Or char_Renamed = "v" Or char_Renamed = "w" Or char_Renamed = "x" Or _
-                char_Renamed = "y" Or char_Renamed = "z" Or _
-                char_Renamed = "A" Or char_Renamed = "B" Or char_Renamed = "C" Or char_Renamed = "D" Or _
-                char_Renamed = "E" Or char_Renamed = "F" Or char_Renamed = "G" Or char_Renamed = "H" Or _
-                char_Renamed = "I" Or char_Renamed = "J" Or char_Renamed = "K" Or char_Renamed = "L" Or _
-                char_Renamed = "M" Or char_Renamed = "N" Or char_Renamed = "O" Or char_Renamed = "P" Or _
-                char_Renamed = "Q" Or char_Renamed = "R" Or char_Renamed = "S" Or char_Renamed = "T" Or _
-                char_Renamed = "U" Or char_Renamed = "V" Or char_Renamed = "W" Or char_Renamed = "X" Or _
-                char_Renamed = "Y" Or char_Renamed = "Z" Or _
-                char_Renamed = "-" Or char_Renamed = "+" Or char_Renamed = "." Or char_Renamed = "_" Then Is_Delimiter = False Else _
+        If IsNumeric(character) Or _
+                character = "a" Or character = "b" Or character = "c" Or character = "d" Or _
+                character = "e" Or character = "f" Or character = "g" Or character = "h" Or _
+                character = "i" Or character = "j" Or character = "k" Or character = "l" Or _
+                character = "m" Or character = "n" Or character = "o" Or character = "p" Or _
+                character = "q" Or character = "r" Or character = "s" Or character = "t" Or _
+                character = "u" Or character = "v" Or character = "w" Or character = "x" Or _
+                character = "y" Or character = "z" Or _
+                character = "A" Or character = "B" Or character = "C" Or character = "D" Or _
+                character = "E" Or character = "F" Or character = "G" Or character = "H" Or _
+                character = "I" Or character = "J" Or character = "K" Or character = "L" Or _
+                character = "M" Or character = "N" Or character = "O" Or character = "P" Or _
+                character = "Q" Or character = "R" Or character = "S" Or character = "T" Or _
+                character = "U" Or character = "V" Or character = "W" Or character = "X" Or _
+                character = "Y" Or character = "Z" Or _
+                character = "-" Or character = "+" Or character = "." Or character = "_" Then Is_Delimiter = False Else _
                 Is_Delimiter = True
     End Function
 
@@ -1101,7 +1101,7 @@ ShellError:
     '*****************************************************************
     '* Class Initialization
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         '*****************************************************************
         '* Initialize Local Variables
 
@@ -1109,7 +1109,7 @@ ShellError:
 
     Public Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
         RiverCellsAvailable = False
     End Sub
 
@@ -1338,7 +1338,7 @@ ShellError:
     ''' </summary>
     Public Sub SetInactiveCellsFlag(ByVal pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass)
         Dim j As Integer
-        Dim inactiveField As Integer
+        Dim cellField As Integer
         Dim l As Integer
         Dim nCells As Long
         Dim k As Integer
@@ -1371,7 +1371,7 @@ ShellError:
 
         iFeatureCursor = pFClass.Search(Nothing, True)
         FeatureBuffer = pFClass.CreateFeatureBuffer
-        inactiveField = pFClass.FindField("Cell")
+        cellField = pFClass.FindField("Cell")
         'IF layers>1 then the cells must be joined. So if all layers are inactive then the cell is marked as inactive
         nCells = 0
 
@@ -1383,7 +1383,7 @@ ShellError:
                 For l = 1 To Me.Nlay
                     ' CInt(True) is -1 in Visual Basic, so active cells are stored as -1 and
                     ' inactive ones as 0.
-                    feature.Value(feature.Fields.FindField("Active_Cell_" & l)) = CInt(Me.activeCells(l)(feature.Value(inactiveField) - 1))
+                    feature.Value(feature.Fields.FindField("Active_Cell_" & l)) = CInt(Me.activeCells(l)(feature.Value(cellField) - 1))
                     feature.Store()
                     iFeatureCursor.Flush()
 

@@ -74,7 +74,7 @@ Public Class RasterUtilsClass
                     Optional ByRef NewRows As Short = 0, Optional ByRef NewCols As Short = 0)
         'simply the file to this method and it sets all the necessary statistics
         Dim j As Integer
-        Dim MyfileName As String
+        Dim TextLine As String
         Dim TRowValues() As Double
         Dim k As Integer
         Dim SrRDr As StreamReader
@@ -82,26 +82,26 @@ Public Class RasterUtilsClass
         Try
 
             SrRDr = New StreamReader(FileName)
-            MyfileName = SrRDr.ReadLine
+            TextLine = SrRDr.ReadLine
             ' Everything after the first space is taken as the value, so "ncols 10" gives 10. The
             ' key and value must be separated by exactly one space, and the value must fit in a
             ' Short.
-            NumCols = Split(MyfileName, " ", 2)(1)
+            NumCols = Split(TextLine, " ", 2)(1)
             ' The Orig sizes always keep the file's header size, even when NewRC overrides NumCols
             ' and NumRows below. WriteToFIle relies on them.
             OrigNumCols = NumCols
 
-            MyfileName = SrRDr.ReadLine
-            NumRows = Split(MyfileName, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            NumRows = Split(TextLine, " ", 2)(1)
             OrigNumRows = NumRows
-            MyfileName = SrRDr.ReadLine
-            XLLC = Split(MyfileName, " ", 2)(1)
-            MyfileName = SrRDr.ReadLine
-            YLLC = Split(MyfileName, " ", 2)(1)
-            MyfileName = SrRDr.ReadLine
-            CS = Split(MyfileName, " ", 2)(1)
-            MyfileName = SrRDr.ReadLine
-            Nodata = Split(MyfileName, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            XLLC = Split(TextLine, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            YLLC = Split(TextLine, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            CS = Split(TextLine, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            Nodata = Split(TextLine, " ", 2)(1)
 
             ' Passing False means use the caller's NewRows and NewCols instead of the header size.
             If NewRC = False Then
@@ -119,7 +119,7 @@ Public Class RasterUtilsClass
 
             MReadvalues = New Object(NumRows) {}
             j = 0
-            MyfileName = SrRDr.ReadLine
+            TextLine = SrRDr.ReadLine
             For j = 1 To NumRows
                 If Pbar Is Nothing Then
                 Else
@@ -129,14 +129,14 @@ Public Class RasterUtilsClass
 
                 ReDim TRowValues(NumCols)
                 For k = 1 To NumCols
-                    tempval = ParseString(MyfileName, " ", k)
-                    TRowValues(k) = ParseString(MyfileName, " ", k)
+                    tempval = ParseString(TextLine, " ", k)
+                    TRowValues(k) = ParseString(TextLine, " ", k)
 
                 Next
 
                 MReadvalues(j) = TRowValues
 
-                MyfileName = SrRDr.ReadLine
+                TextLine = SrRDr.ReadLine
             Next j
             SrRDr.Close()
         Catch EX As Exception
@@ -156,13 +156,13 @@ Public Class RasterUtilsClass
     Optional ByVal ReadHeader As Boolean = True)
         'simply the file to this method and it sets all the necessary statistics
         Dim j As Integer
-        Dim MyfileName As String
+        Dim TextLine As String
         Dim TRowValues() As Double
         Dim k As Integer
         Dim SrRDr As StreamReader
         Dim TmpStrs() As String
         Dim LogFile As StreamWriter
-        Dim TempRows As Short
+        Dim ExpectedCols As Short
 
         LogFile = File.AppendText("I:\temp\NexradLog.txt")
         Try
@@ -179,26 +179,26 @@ Public Class RasterUtilsClass
             Next j
 
             SrRDr = New StreamReader(FileName)
-            MyfileName = SrRDr.ReadLine
-            If ReadHeader Then NumCols = Split(MyfileName, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            If ReadHeader Then NumCols = Split(TextLine, " ", 2)(1)
             ' This holds the column count used to check each row. When ReadHeader is False, it is
             ' the count from the previous read.
-            TempRows = NumCols
+            ExpectedCols = NumCols
 
             If ReadHeader Then OrigNumCols = NumCols
 
-            MyfileName = SrRDr.ReadLine
-            If ReadHeader Then NumRows = Split(MyfileName, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            If ReadHeader Then NumRows = Split(TextLine, " ", 2)(1)
             If ReadHeader Then OrigNumRows = NumRows
 
-            MyfileName = SrRDr.ReadLine
-            If ReadHeader Then XLLC = Split(MyfileName, " ", 2)(1)
-            MyfileName = SrRDr.ReadLine
-            If ReadHeader Then YLLC = Split(MyfileName, " ", 2)(1)
-            MyfileName = SrRDr.ReadLine
-            If ReadHeader Then CS = Split(MyfileName, " ", 2)(1)
-            MyfileName = SrRDr.ReadLine
-            If ReadHeader Then Nodata = Split(MyfileName, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            If ReadHeader Then XLLC = Split(TextLine, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            If ReadHeader Then YLLC = Split(TextLine, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            If ReadHeader Then CS = Split(TextLine, " ", 2)(1)
+            TextLine = SrRDr.ReadLine
+            If ReadHeader Then Nodata = Split(TextLine, " ", 2)(1)
 
             If NewRC = False Then
                 NumCols = NewCols
@@ -213,16 +213,16 @@ Public Class RasterUtilsClass
 
             MReadvalues = New Object(NumRows) {}
             j = 0
-            MyfileName = SrRDr.ReadLine
+            TextLine = SrRDr.ReadLine
             For j = 1 To NumRows
                 Pbar.PerformStep()
 
                 ReDim TRowValues(NumCols - 1)
 
-                TmpStrs = MyfileName.Split(" ")
+                TmpStrs = TextLine.Split(" ")
                 ' Each row is expected to end with a trailing space, which is the format
                 ' WriteToFIle produces. For example, "1 2 3 " splits into 4 pieces for 3 columns.
-                If TmpStrs.Length <> TempRows + 1 Then
+                If TmpStrs.Length <> ExpectedCols + 1 Then
                     'Error
                     RasterUtilsClass.Log("Error reading values in file :" & FileName, LogFile, True)
                 End If
@@ -238,7 +238,7 @@ Public Class RasterUtilsClass
 
                 MReadvalues(j) = TRowValues
 
-                MyfileName = SrRDr.ReadLine
+                TextLine = SrRDr.ReadLine
             Next j
             SrRDr.Close()
         Catch EX As Exception
@@ -300,7 +300,7 @@ Public Class RasterUtilsClass
 
     End Sub
 
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         ' This creates an empty array, so ValuesRaster is valid before any read.
         ReDim MainCollect(-1)
         NumRows = -9999
@@ -312,7 +312,7 @@ Public Class RasterUtilsClass
     End Sub
     Public Sub New()
         MyBase.New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
     ''' <summary>
     ''' Returns field viNumber, counting from 1. Empty input, a string with no delimiter, or a field
@@ -321,7 +321,7 @@ Public Class RasterUtilsClass
     Public Function ParseString(ByVal vsString As String, _
         ByVal vsDelimiter As String, _
         ByVal viNumber As Integer) As Object
-        Dim XX As Integer
+        Dim FieldCount As Integer
         Dim ResultString As String
         Dim FoundAt As Integer
         Dim PrevFound As Integer
@@ -337,27 +337,27 @@ Public Class RasterUtilsClass
             Do Until InStr(PrevFound + 1, vsString, vsDelimiter) = 0
                 PrevFound = FoundAt
                 FoundAt = InStr(FoundAt + 1, vsString, vsDelimiter)
-                XX = XX + 1
+                FieldCount = FieldCount + 1
             Loop
 
-            If viNumber > XX Then Exit Function
+            If viNumber > FieldCount Then Exit Function
             FoundAt = 1
-            XX = 0
+            FieldCount = 0
             Do
                 PrevFound = FoundAt
                 FoundAt = InStr(FoundAt + 1, vsString, vsDelimiter)
                 If Trim(ResultString) = "" Then
                     ResultString = Mid(vsString, 1, FoundAt - 1)
-                    XX = XX + 1
+                    FieldCount = FieldCount + 1
                 Else
                     If FoundAt > 0 Then
                         ResultString = Mid(vsString, PrevFound + 1, FoundAt - 1 - PrevFound)
                     Else
                         ResultString = Mid(vsString, PrevFound + 1)
                     End If
-                    XX = XX + 1
+                    FieldCount = FieldCount + 1
                 End If
-                If XX = viNumber Then
+                If FieldCount = viNumber Then
                     ParseString = ResultString
                     Exit Do
                 End If
