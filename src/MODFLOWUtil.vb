@@ -98,9 +98,9 @@ Public Class MODFLOWUtil
                 If MODFLOWVer2k Then
                     ' The 2000 layout is one flat array per step: with 10 rows and 20 columns,
                     ' layer 2, cell 5 is index 1*200+5 = 205.
-                    value = CType(m_Values(TimeStep)((layer - 1) * (Me.Nrow * Me.Ncol) + CellNum), Single)
+                    value = m_Values(TimeStep)((layer - 1) * (Me.Nrow * Me.Ncol) + CellNum)
                 Else
-                    value = CType(m_Values(TimeStep)(layer)(CellNum), Single)
+                    value = m_Values(TimeStep)(layer)(CellNum)
                 End If
                 ' And binds tighter than Or, so this reads (negOnly And value < 0) Or Not negOnly:
                 ' every value is added unless negOnly is set, and then only negative ones.
@@ -1087,7 +1087,7 @@ Public Class MODFLOWUtil
         process_handle = OpenProcess(SYNCHRONIZE, 0, process_id)
         If process_handle <> 0 Then
             ' Wait for the program to exit.
-            WaitForSingleObject(process_handle, -1)
+            WaitForSingleObject(process_handle, INFINITE)
 
             ' Close the process handle.
             CloseHandle(process_handle)
@@ -1502,9 +1502,7 @@ ShellError:
     End Function
 
     Public Shared Function GetIntersectCells(ByVal m_app As ESRI.ArcGIS.Framework.IApplication, ByVal pFeature() As ESRI.ArcGIS.Geodatabase.IFeature, ByVal geometryField As String, ByVal SelectType As String, ByVal gridLayerName As String, Optional ByVal m_where As String = "") As Data.DataRow()
-        Dim retRes As System.Data.DataTable
-        retRes = GetIntersectCellsTable(m_app, pFeature, geometryField, SelectType, gridLayerName, m_where)
-        Return retRes.Select
+        Return GetIntersectCellsTable(m_app, pFeature, geometryField, SelectType, gridLayerName, m_where).Select
 
     End Function
 

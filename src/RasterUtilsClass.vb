@@ -78,7 +78,6 @@ Public Class RasterUtilsClass
         Dim TRowValues() As Double
         Dim k As Integer
         Dim SrRDr As StreamReader
-        Dim tempval As Double
         Try
 
             SrRDr = New StreamReader(FileName)
@@ -129,7 +128,6 @@ Public Class RasterUtilsClass
 
                 ReDim TRowValues(NumCols)
                 For k = 1 To NumCols
-                    tempval = ParseString(TextLine, " ", k)
                     TRowValues(k) = ParseString(TextLine, " ", k)
 
                 Next
